@@ -457,6 +457,7 @@ Partial Public Class SNMP_Info
 
 
         Try
+            Return getSNMPWindowsMemTotal(ipAddress, Community, Community, Version)
 
         Catch ex As Exception
         End Try

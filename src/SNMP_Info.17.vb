@@ -324,7 +324,7 @@ Partial Public Class SNMP_Info
     End Function
 
     ''' <summary>
-    ''' Polls the latest result of one probe, reading its status and its value on each pass.
+    ''' Reads the latest result of one probe, its status and its value, once.
     ''' </summary>
     Public Function readLatestIPSLA_MonitorValue(ByVal ipaddress As String, ByVal readcommunity As String, ByVal version As Integer, ByVal MonitorIndex As Integer) As FGGeneral.SNMP_Data
         Dim result As New FGGeneral.SNMP_Data
@@ -352,9 +352,7 @@ nextmonitortest:
                     .DataLoss = 100
                 End With
             End If
-            ' Waits 60000 ms, one minute, between polls.
-            Thread.Sleep(60000)
-            GoTo nextmonitortest
+            Return result
         Catch ex As Exception
             With result
                 .DataType = "integer"
@@ -381,7 +379,11 @@ nextmonitortest:
 
             snmpwalkdata = SNMPGetNextArray(ip, community, version, snmpgetdatalist)
 
-            Return Nothing
+            Dim rows As New FGGeneral.SNMPWalkCollection
+            For Each row As Vb() In snmpwalkdata
+                rows.AddRange(SNMPValToWalkData(row))
+            Next
+            Return rows
         Catch ex As Exception
             Return Nothing
         End Try

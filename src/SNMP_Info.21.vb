@@ -78,7 +78,7 @@ Partial Public Class SNMP_Info
                         End If
                         Dim tmpOID() As String = Split(IfName.OID, ".")
                         Dim NodeIndex As Long = CLng(tmpOID(tmpOID.Length - 1))
-                        Dim NodeInterface As SNMP_IfIndexOperationalStatus = IfInterfaces.Find(Function(a) a.IfIndex = NodeIndex)
+                        Dim NodeInterface As SNMP_IfIndexOperationalStatus = IfInterfaces.Find(Function(a) a.NodeIndex = NodeIndex)
                         If Not IsNothing(NodeInterface) Then
                             If Not String.IsNullOrEmpty(IfName.Value.ToString) Then
                                 NodeInterface.NodeIfName = IfName.Value.ToString

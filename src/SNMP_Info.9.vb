@@ -458,7 +458,7 @@ Partial Public Class SNMP_Info
                     ' The CInt conversions below throw on a non-numeric value, which ends the
                     ' whole walk and makes the function return Nothing. CBool turns any nonzero
                     ' integer into True.
-                    If splitstr2.Contains("1.3.6.1.4.1.9.9.42.1.2.1.1.1") Then
+                    If splitstr2.Contains("1.3.6.1.4.1.9.9.42.1.2.1.1.1.") Then
                         ' rttMonCtrlAdminIndex
                         rttadmincoll.CtrlAdminIndex(CInt(splitstr)) = CInt(valsnmp.ToString)
                     ElseIf splitstr2.Contains("1.3.6.1.4.1.9.9.42.1.2.1.1.2") Then

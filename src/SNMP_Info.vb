@@ -9,8 +9,15 @@ Partial Public Class SNMP_Info
     Private _GlobalTimeout As Integer = 3000
     Private _GlobalRetries As Integer = 3
 
+    ''' <summary>
+    ''' VB's Chr and Asc use the ANSI code page 1252, which .NET has only through this provider.
+    ''' </summary>
+    Shared Sub New()
+        System.Text.Encoding.RegisterProvider(System.Text.CodePagesEncodingProvider.Instance)
+    End Sub
+
     ' ERROR EVENT
-    Public Event ReturnError(ByVal Context As String, ByVal ErrorMessage As String)
+    Public Event ReturnError As ReturnErrorEventHandler
 
     ''' <summary>
     ''' Interface-table column OIDs. An interface index must be appended before they can be queried.
@@ -18,11 +25,11 @@ Partial Public Class SNMP_Info
     Private IfInOctets As String = "1.3.6.1.2.1.2.2.1.10"
     Private IfOutOctets As String = "1.3.6.1.2.1.2.2.1.16"
 
-    Public Event ReturnSNMPInOut(ByVal quantity As Long)
-    Public Event ReturnSNMPInOutAllCounters(ByVal quantityIn As Long, ByVal quantityOut As Long, ByVal quantityAllIn As Long, ByVal quantityAllOut As Long)
-    Public Event ReturnSNMPError(ByVal ErrorMessage As String)
-    Public Event ReturnSNMPUptimeError()
-    Public Event ReturnSNMPUptime(ByVal SNMPUPTimeInHundreadSecs As Long)
+    Public Event ReturnSNMPInOut As ReturnSNMPInOutEventHandler
+    Public Event ReturnSNMPInOutAllCounters As ReturnSNMPInOutAllCountersEventHandler
+    Public Event ReturnSNMPError As ReturnSNMPErrorEventHandler
+    Public Event ReturnSNMPUptimeError As ReturnSNMPUptimeErrorEventHandler
+    Public Event ReturnSNMPUptime As ReturnSNMPUptimeEventHandler
 
     Property SNMP_TimeOut() As Integer
         Get

@@ -124,7 +124,7 @@ Partial Public Class SNMP_Info
 
                             oid = New Oid(ep)
                             vb = New Vb(oid)
-                            request = New Pdu(PduType.Getnext, oid)
+                            request = New Pdu(PduType.Get, oid)
 
                             Dim value As Object = Nothing
 
@@ -158,7 +158,7 @@ Partial Public Class SNMP_Info
                                         value = sxx.Value
 
                                     Case SmiSyntax.ASN_APP_IPADDRESS
-                                        Dim sxx As IpAddress = sx
+                                        Dim sxx As Org.Snmp.Snmp_pp.IpAddress = sx
                                         value = CStr(value)
                                         value = sxx.ToString()
 
@@ -327,7 +327,7 @@ Partial Public Class SNMP_Info
 
     Public Function getSNMP_rttMonCtrilAdminTable(ipaddress As String, readcommunity As String, writeCommunity As String) As ArrayList
 
-        Return Nothing
+        Return getSNMP_rttMonCtrlAdminIndex(ipaddress, readcommunity, 1)
 
     End Function
 
