@@ -38,7 +38,7 @@ export MIBS=
 start() {
     SNMP_PERSISTENT_DIR=$run/persist snmpd -C -c "$run/snmpd.conf" -p "$run/snmpd.pid" -Lf "$run/snmpd.log"
     for _ in $(seq 100); do
-        snmpget -v2c -c public -t 1 -r 0 127.0.0.1 .1.3.6.1.4.1.9.9.43.1.1.1.0 >/dev/null 2>&1 && return 0
+        snmpget -v2c -c public -t 1 -r 0 127.0.0.1 .1.3.6.1.4.1.9.9.43.1.1.1.0 2>/dev/null | grep -q Timeticks && return 0
         sleep 0.2
     done
     echo "snmpd did not answer; see $run/snmpd.log" >&2
