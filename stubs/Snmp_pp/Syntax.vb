@@ -45,13 +45,8 @@ Namespace Org.Snmp.Snmp_pp
     ''' <summary>Bytes; text goes in and out as code page 1252, one byte a character.</summary>
     Public Class OctetStr
         Inherits SnmpSyntax
-        Private Shared ReadOnly Ansi As Encoding
+        Private Shared ReadOnly Ansi As Encoding = CodePagesEncodingProvider.Instance.GetEncoding(1252)
         Public ReadOnly Property Bytes As Byte()
-
-        Shared Sub New()
-            Encoding.RegisterProvider(CodePagesEncodingProvider.Instance)
-            Ansi = Encoding.GetEncoding(1252)
-        End Sub
 
         Public Sub New(text As String)
             Bytes = Ansi.GetBytes(text)
