@@ -30,6 +30,12 @@ Public Class FaultTests
         Assert.StartsWith("Check the configuration for the device", counterText)
         Assert.Null(info.getSNMP_IfIndex(Silent, Read, Write))
         Assert.Null(info.WalkSubTree2(Silent, Read, 2, "1.3.6.1.2.1.1", 200))
+        Assert.Equal(0L, info.getSNMPCiscoCPU5Min(Silent, Read, Write, ""))
+        Assert.Null(info.DiscoverHostResoucesNetApp(Silent, Read, 2))
+        Assert.Empty(info.getCiscoVlanAccessByIfIndex(Silent, Cred(1), 200))
+        Assert.Null(info.getSNMP_rttMonCtrlAdminIndex(Silent, Read, 1))
+        Assert.Null(info.getLLDPRemoteManAddr(Silent, Cred(2), 200))
+        Assert.Null(info.getSNMPipNetToMediaTable(Silent, Read, 1))
         Assert.False(info.SNMPGetArray(Silent, Read, 1, New ArrayList From {New SNMP_Data_Value("1.3.6.1.2.1.1.5.0", SNMP_DataType.SNMP_STR)}, 200, 0).Status)
         Assert.Contains(errors, Function(e) e.StartsWith("getSNMP_InterfaceIndexNumber - SNMP"))
     End Sub
@@ -58,6 +64,16 @@ Public Class FaultTests
         Assert.Null(info.SNMPGetData(Ip, Read, 1, Missing))
         Assert.Equal("", info.SNMPGet(Ip, Read, 1, Missing))
         Assert.Equal("Failed to get Dell iDrac CPU Health", info.getSNMPHWH_Dell_iDrac_CPU(Ip, Cred(1), "9.9").StatusText)
+        Assert.False(info.EnableSNMPInterface(Ip, Write, 2, 999999).Status)
+        Assert.False(info.CopyCiscoConfigToTFTPServer(Ip, Write, 1, "127.0.0.9", "router.cfg").Status)
+        Dim probe = info.readLatestIPSLA_MonitorValue(Ip, Read, 1, 99)
+        Assert.Equal({"False", "100"}, {probe.Status.ToString(), probe.DataLoss.ToString()})
+        Assert.Null(info.getProcessInfo(Ip, Read, 2, "no-such-process"))
+        Dim port As Object() = Nothing
+        AddHandler info.ReturnSNMPInOutAllCounters, Sub(time, ip, id, inOctets, outOctets, inUcast, inNUcast, inDiscards, inErrors, unknownProtos, outUcast, outNUcast, outDiscards, outErrors, qLen, failed, newUptime, oldUptime, version, hcIn, hcInUcast, hcInNUcast, hcOut, hcOutUcast, hcOutNUcast, admin, oper, lastChange, text, type, speed) port = {id, failed, text}
+        info.getSNMP_IfFibreChannelInterfaceCounter(Ip, Read, Write, 9, Date.Now)
+        Assert.Equal({9, True}, port.Take(2))
+        Assert.StartsWith("SNMP error status 2 at index", CStr(port(2)))
         Dim notWritable = info.SNMPSet(Ip, Write, 2, "1.3.6.1.2.1.1.1.0", "new description", SNMP_DataType.String)
         Assert.Equal({"False", "SNMP error status 17 at index 1"}, {notWritable.Status.ToString(), notWritable.StatusText})
     End Sub
