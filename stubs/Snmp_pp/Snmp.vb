@@ -119,12 +119,7 @@ Namespace Org.Snmp.Snmp_pp
                     Do
                         Dim left = (deadline - Date.UtcNow).TotalMilliseconds
                         If left <= 0 OrElse Not socket.Poll(CInt(left * 1000), SelectMode.SelectRead) Then Exit Do
-                        Dim n As Integer
-                        Try
-                            n = socket.Receive(buffer)
-                        Catch ex As SocketException
-                            Exit Do
-                        End Try
+                        Dim n = socket.Receive(buffer)
                         If accept(buffer.Take(n).ToArray()) Then Return
                     Loop
                 Next

@@ -15,7 +15,7 @@ Namespace Org.Snmp.Snmp_pp
             Dim user = Usm.Users(target.User)
             Dim engineId = Array.Empty(Of Byte)()
             Dim boots, time As Integer
-            Dim discovery = Message(New Pdu(PduType.Get, Array.Empty(Of Vb)()), &H4, engineId, 0, 0, "", Function(scoped) scoped, Nothing)
+            Dim discovery = Message(New Pdu(PduType.Get, Array.Empty(Of Vb)()), &H4, engineId, 0, 0, "", Nothing, Nothing)
             Dim report As Pdu = Nothing
             Snmp.Exchange(target, discovery, Function(reply) Receive(reply, Nothing, report, engineId, boots, time))
 
