@@ -9,7 +9,7 @@ here=$(cd "$(dirname "$0")" && pwd)
 run=$here/run
 if ! command -v snmpd >/dev/null || ! command -v snmpget >/dev/null; then
     apt-get update -qq
-    DEBIAN_FRONTEND=noninteractive apt-get install -y -qq snmpd snmp >/dev/null
+    DEBIAN_FRONTEND=noninteractive apt-get install -y -qq --no-install-recommends snmpd snmp >/dev/null
     service snmpd stop >/dev/null 2>&1 || true
 fi
 stop() {
