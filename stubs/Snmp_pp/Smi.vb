@@ -79,7 +79,6 @@ Namespace Org.Snmp.Snmp_pp
         SNMP_PDU_GET = &HA0
         GetNext = &HA1
         SNMP_PDU_GETNEXT = &HA1
-        Response = &HA2
         set_request = &HA3
         Report = &HA8
     End Enum
