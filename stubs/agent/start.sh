@@ -2,8 +2,8 @@
 # Device stand-in: starts Debian's snmpd (net-snmp) on udp:127.0.0.1:161 as the network devices that
 # the jobs read, communities public (read) and private (write), SNMPv3 user snmpv3user. snmpd serves
 # this machine's own standard objects; snmpd.conf adds the vendor objects, PassTable the Cisco IP SLA
-# and config tables from cisco.data. Installs snmpd when it is missing and stops the instance it
-# started before. Usage: bash stubs/agent/start.sh
+# and config tables from cisco.data; the processor loads are fixed here. Installs snmpd when it is
+# missing and stops the instance it started before. Usage: bash stubs/agent/start.sh
 set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
 run=$here/run
@@ -33,6 +33,11 @@ dotnet build "$here/PassTable/PassTable.vbproj" -o "$run/PassTable" -nologo -v q
         for column in 3 4 14; do echo "override -rw .1.3.6.1.4.1.9.9.96.1.1.1.1.$column.$row integer 0"; done
         echo "override .1.3.6.1.4.1.9.9.96.1.1.1.1.10.$row integer 3"
     done
+    # hrProcessorLoad: snmpd gives this machine's processors a load only from its second minute on,
+    # and it changes. Each processor row (196608 + the N of a cpuN line of /proc/stat; two rows when
+    # there is none) gets a fixed load instead.
+    cpus=$(sed -n 's/^cpu\([0-9]\+\) .*/\1/p' /proc/stat)
+    for n in ${cpus:-0 1}; do echo "override .1.3.6.1.2.1.25.3.3.1.2.$((196608 + n)) integer $(((12 + 18 * n) % 100))"; done
 } > "$run/snmpd.conf"
 export MIBS=
 start() {
@@ -45,11 +50,4 @@ start() {
     return 1
 }
 start
-if ! snmpwalk -v2c -c public -On 127.0.0.1 .1.3.6.1.2.1.25.3.3.1.2 | grep -q "= INTEGER"; then
-    # This machine reports no processors to snmpd: two hrProcessorLoad rows stand in.
-    echo "override .1.3.6.1.2.1.25.3.3.1.2.196608 integer 12" >> "$run/snmpd.conf"
-    echo "override .1.3.6.1.2.1.25.3.3.1.2.196609 integer 30" >> "$run/snmpd.conf"
-    stop
-    start
-fi
 echo "snmpd answers on udp:127.0.0.1:161"
