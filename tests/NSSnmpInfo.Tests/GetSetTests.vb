@@ -53,7 +53,16 @@ Public Class GetSetTests
         Dim whole = info.Walk(Ip, Read, 2)
         Assert.Contains(whole, Function(w) w.OID = "1.3.6.1.2.1.1.2.0" AndAlso w.Value = "1.3.6.1.4.1.8072.3.2.10")
         Assert.Contains(whole, Function(w) w.OID = "1.3.6.1.4.1.9.9.43.1.1.3.0" AndAlso w.Value = "90000")
-        Assert.Equal(whole.Count, info.Walk2(Ip, Read, "", 2, 3000).Count)
+        ' This machine's objects change between two whole walks: each walk runs to the end of the view
+        ' and names each object once, and both give the stand-in's fixed vendor objects alike.
+        Dim walked = info.Walk2(Ip, Read, "", 2, 3000)
+        For Each walk As List(Of SNMP_Walk_Data) In {whole, walked}
+            Assert.Equal("endOfMibView", walk.Last().DataType)
+            Assert.Equal(walk.Count - 1, walk.Select(Function(w) w.OID).Distinct().Count())
+        Next
+        Dim vendor = Function(walk As List(Of SNMP_Walk_Data)) walk.Where(Function(w) w.OID.StartsWith("1.3.6.1.4.1.") AndAlso
+            Not w.OID.StartsWith("1.3.6.1.4.1.2021.") AndAlso Not w.OID.StartsWith("1.3.6.1.4.1.8072.")).Select(Function(w) w.OID & " " & w.Value).ToList()
+        Assert.Equal(vendor(whole), vendor(walked))
         Dim system = info.WalkToSystemInformation(info.WalkSubTree2(Ip, Read, 1, "1.3.6.1.2.1.1", 3000))
         Assert.Equal("1.3.6.1.4.1.8072.3.2.10", system.SysObjectID)
         Assert.Equal(Environment.MachineName, system.SysName)

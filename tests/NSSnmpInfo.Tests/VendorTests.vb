@@ -66,9 +66,11 @@ Public Class VendorTests
     <Fact>
     Sub J18_Processes()
         Dim info As New SNMP_Info
+        ' Processes come and go (snmpd forks too): a process is matched by its pid, the agent and pid 1.
         Dim snmpd = Process.GetProcessesByName("snmpd").Select(Function(p) p.Id).ToList()
         Dim processes = info.getHostRessourcesProcesses(Ip, Read, 2)
-        Assert.Equal(snmpd, processes.Where(Function(p) p.ProcessName = "snmpd").Select(Function(p) p.ProcessID))
+        Assert.Contains(processes, Function(p) p.ProcessName = "snmpd" AndAlso snmpd.Contains(p.ProcessID))
+        Assert.Equal(Process.GetProcessById(1).ProcessName, processes.Single(Function(p) p.ProcessID = 1).ProcessName)
         Assert.Contains(info.getProcessInfo(Ip, Read, 1, "snmpd").ProcessID, snmpd)
     End Sub
 
