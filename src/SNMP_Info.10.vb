@@ -62,11 +62,8 @@ Partial Public Class SNMP_Info
                                 ' with no owner row makes the assignment below throw, and the
                                 ' whole walk then ends in the Catch.
                                 item = Result.Find(Function(x) x.rttMonCtrlAdminIndex = Index1)
-                                Dim enc = New System.Text.UTF8Encoding
-                                ' The tag value is treated as Base64 text and decoded as UTF-8. A
-                                ' value that is not valid Base64 throws FormatException, which
-                                ' also ends the whole walk.
-                                item.rttMonCtrlAdminTag = enc.GetString(System.Convert.FromBase64String(entry.Value.ToString))
+                                ' The tag is a DisplayString and is kept as the text of the value.
+                                item.rttMonCtrlAdminTag = entry.Value.ToString
                             Case oidString.StartsWith("1.3.6.1.4.1.9.9.42.1.2.1.1.4") 'rttMonCtrlAdminRttType
                                 Index1 = parts(parts.Length - 1)
                                 Dim item As SNMP_rttMonCtrlAdminTable
@@ -91,7 +88,8 @@ Partial Public Class SNMP_Info
                                 Index1 = parts(parts.Length - 1)
                                 Dim item As SNMP_rttMonCtrlAdminTable
                                 item = Result.Find(Function(x) x.rttMonCtrlAdminIndex = Index1)
-                                item.rttMonCtrlAdminVerifyData = CBool(CInt(entry.Value.ToString))
+                                ' TruthValue: 1 is true, 2 is false.
+                                item.rttMonCtrlAdminVerifyData = (CInt(entry.Value.ToString) = 1)
                             Case oidString.StartsWith("1.3.6.1.4.1.9.9.42.1.2.1.1.9") 'rttMonCtrlAdminStatus
                                 Index1 = parts(parts.Length - 1)
                                 Dim item As SNMP_rttMonCtrlAdminTable
@@ -101,7 +99,7 @@ Partial Public Class SNMP_Info
                                 Index1 = parts(parts.Length - 1)
                                 Dim item As SNMP_rttMonCtrlAdminTable
                                 item = Result.Find(Function(x) x.rttMonCtrlAdminIndex = Index1)
-                                item.rttMonCtrlAdminNvgen = CBool(CInt(entry.Value.ToString))
+                                item.rttMonCtrlAdminNvgen = (CInt(entry.Value.ToString) = 1)
 
                         End Select
 
@@ -201,7 +199,7 @@ Partial Public Class SNMP_Info
                 RaiseEvent ReturnSNMPInOut(Date.Now, ipaddress, IfInterface, 0, 0, True)
                 Return Nothing
             Finally
-                snmpSession.Dispose()
+                If Not IsNothing(snmpSession) Then snmpSession.Dispose()
                 snmpSession = Nothing
             End Try
 

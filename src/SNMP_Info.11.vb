@@ -124,6 +124,7 @@ Partial Public Class SNMP_Info
                 Return retData
             End If
         Catch ex As Exception
+            Return New FGGeneral.SNMP_Data With {.Status = False, .StatusText = ex.Message}
         Finally
             SnmpWalkRet = Nothing
         End Try
@@ -151,6 +152,7 @@ Partial Public Class SNMP_Info
                 Return retData
             End If
         Catch ex As Exception
+            Return New FGGeneral.SNMP_Data With {.Status = False, .StatusText = ex.Message}
         Finally
             SnmpWalkRet = Nothing
         End Try
@@ -176,6 +178,7 @@ Partial Public Class SNMP_Info
                 Return retData
             End If
         Catch ex As Exception
+            Return New FGGeneral.SNMP_Data With {.Status = False, .StatusText = ex.Message}
         Finally
             SnmpWalkRet = Nothing
         End Try
@@ -201,6 +204,7 @@ Partial Public Class SNMP_Info
                 Return retData
             End If
         Catch ex As Exception
+            Return New FGGeneral.SNMP_Data With {.Status = False, .StatusText = ex.Message}
         Finally
             SnmpWalkRet = Nothing
         End Try
@@ -228,6 +232,7 @@ Partial Public Class SNMP_Info
                 Return retData
             End If
         Catch ex As Exception
+            Return New FGGeneral.SNMP_Data With {.Status = False, .StatusText = ex.Message}
         Finally
             SnmpWalkRet = Nothing
         End Try
@@ -256,6 +261,7 @@ Partial Public Class SNMP_Info
                 Return retData
             End If
         Catch ex As Exception
+            Return New FGGeneral.SNMP_Data With {.Status = False, .StatusText = ex.Message}
         Finally
             SnmpWalkRet = Nothing
         End Try
@@ -282,6 +288,7 @@ Partial Public Class SNMP_Info
                 Return retData
             End If
         Catch ex As Exception
+            Return New FGGeneral.SNMP_Data With {.Status = False, .StatusText = ex.Message}
         Finally
             SnmpWalkRet = Nothing
         End Try
@@ -313,6 +320,7 @@ Partial Public Class SNMP_Info
                 Return retData
             End If
         Catch ex As Exception
+            Return New FGGeneral.SNMP_Data With {.Status = False, .StatusText = ex.Message}
         Finally
             SnmpWalkRet = Nothing
         End Try
@@ -341,6 +349,7 @@ Partial Public Class SNMP_Info
                 Return retData
             End If
         Catch ex As Exception
+            Return New FGGeneral.SNMP_Data With {.Status = False, .StatusText = ex.Message}
         Finally
             SnmpWalkRet = Nothing
         End Try
@@ -369,6 +378,7 @@ Partial Public Class SNMP_Info
                 Return retData
             End If
         Catch ex As Exception
+            Return New FGGeneral.SNMP_Data With {.Status = False, .StatusText = ex.Message}
         Finally
             SnmpWalkRet = Nothing
         End Try
@@ -395,6 +405,7 @@ Partial Public Class SNMP_Info
                 Return retData
             End If
         Catch ex As Exception
+            Return New FGGeneral.SNMP_Data With {.Status = False, .StatusText = ex.Message}
         Finally
             SnmpWalkRet = Nothing
         End Try
@@ -421,6 +432,7 @@ Partial Public Class SNMP_Info
                 Return retData
             End If
         Catch ex As Exception
+            Return New FGGeneral.SNMP_Data With {.Status = False, .StatusText = ex.Message}
         Finally
             SnmpWalkRet = Nothing
         End Try
@@ -447,6 +459,7 @@ Partial Public Class SNMP_Info
                 Return retData
             End If
         Catch ex As Exception
+            Return New FGGeneral.SNMP_Data With {.Status = False, .StatusText = ex.Message}
         Finally
             SnmpWalkRet = Nothing
         End Try
@@ -523,11 +536,11 @@ Partial Public Class SNMP_Info
                 Dim tmp2 As Org.Snmp.Snmp_pp.OctetStr = CType(tmp, Org.Snmp.Snmp_pp.OctetStr)
                 Dim tmp3 As String = CType(tmp2, String)
 
-                'Remove percent sign and replace dots with commas
+                'Remove percent sign and replace dots with the culture's decimal separator
                 tmp3 = tmp3.Replace(" %", "")
-                ' The comma swap expects a culture whose decimal separator is a comma. For
-                ' example, "12.5 %" becomes "12,5", which CInt reads as 12.5 and rounds to 12.
-                tmp3 = tmp3.Replace(".", ",")
+                ' CInt parses with the current culture. For example, "12.5 %" becomes 12.5, which
+                ' CInt rounds to 12.
+                tmp3 = tmp3.Replace(".", Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator)
 
                 snmp.Dispose()
                 snmp = Nothing

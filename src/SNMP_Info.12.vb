@@ -34,10 +34,9 @@ Partial Public Class SNMP_Info
                 value = retval
                 Dim sValue As String = value.ToString
                 sValue = sValue.Replace(" MB", "")
-                ' CInt parses with the current culture, so a fractional figure like "3.5" is read
-                ' as 3,5 only where the comma is the decimal separator; CInt then rounds to whole
-                ' MB.
-                sValue = sValue.Replace(".", ",")
+                ' CInt parses with the current culture, so the dot becomes its decimal separator
+                ' and a fractional figure like "3.5" is read as 3.5; CInt then rounds to whole MB.
+                sValue = sValue.Replace(".", Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator)
                 Dim MemTotal As Double = 0
                 ' MB to bytes, e.g. "2048 MB" gives 2048 * 1024 * 1024.0 = 2147483648. The first
                 ' multiply is in Integer, so it overflows above 2097151 MB.
@@ -87,7 +86,7 @@ Partial Public Class SNMP_Info
                 value = retval
                 Dim sValue As String = value.ToString
                 sValue = sValue.Replace(" MB", "")
-                sValue = sValue.Replace(".", ",")
+                sValue = sValue.Replace(".", Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator)
                 Dim MemTotal As Double = 0
                 ' Same MB-to-bytes conversion as in getSNMPQNAPMemTotal, with the same culture and
                 ' overflow rules.

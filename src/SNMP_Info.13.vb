@@ -200,7 +200,7 @@ Partial Public Class SNMP_Info
     Public Function QNAP_StorageValue(ByVal StorageVal As String) As Long
         Dim Total As Long = 0
         Try
-            StorageVal = StorageVal.Replace(".", ",")
+            StorageVal = StorageVal.Replace(".", Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator)
 
             Dim StorageArray As String() = Split(StorageVal, " ")
             Select Case StorageArray(1)

@@ -19,8 +19,8 @@ Partial Public Class SNMP_Info
             Dim octet As New Snmp_pp.OctetStr(Value)
             Dim varBind As New Snmp_pp.Vb(setOid, octet)
             Dim Pdu As New Snmp_pp.Pdu(Snmp_pp.PduType.set_request, varBind)
-            ' Success means only that Invoke returned without throwing. Result is not read, so an
-            ' error status in the response is not checked.
+            ' Invoke throws on an error status in the response, so success means the device took
+            ' the value.
             Dim Result As Snmp_pp.Pdu = snmpSession.Invoke(Pdu, target)
             Dim R As New SNMP_Data()
             R.StatusText = "SNMP Set Succesfully"
@@ -129,9 +129,8 @@ Partial Public Class SNMP_Info
                     Value1(3) = CByte(parts(3))
                     Dim Ipobject As New Snmp_pp.OctetStr(Value1)
                     varBind = New Snmp_pp.Vb(OID1, Ipobject)
-                ' No value is built for SNMP_GUAGE32, so varBind stays Nothing. No request is
-                ' sent, and the call still reports success.
                 Case SNMP_DataType.SNMP_GUAGE32
+                    varBind = New Snmp_pp.Vb(OID1, New Snmp_pp.Gauge32(CLng(Value)))
                 ' Unlike SNMP_IPADDRESS, this uses the library's IpAddress type rather than an
                 ' octet string.
                 Case SNMP_DataType.SNMP_IPADDRESS_OBJ
@@ -222,7 +221,15 @@ Partial Public Class SNMP_Info
                         Catch ex As Exception
                         End Try
                     Case SNMP_DataType.SNMP_GUAGE32
+                        Try
+                            varBinds(i1) = New Snmp_pp.Vb(OID1, New Snmp_pp.Gauge32(CLng(s.Value)))
+                        Catch ex As Exception
+                        End Try
                     Case SNMP_DataType.SNMP_IPADDRESS_OBJ
+                        Try
+                            varBinds(i1) = New Snmp_pp.Vb(OID1, New Snmp_pp.IpAddress(CStr(s.Value)))
+                        Catch ex As Exception
+                        End Try
                 End Select
                 i1 += 1
             Next
@@ -286,6 +293,7 @@ Partial Public Class SNMP_Info
                         Dim Ipobject As New Snmp_pp.OctetStr(Value1)
                         varBinds(i1) = New Snmp_pp.Vb(OID1, Ipobject)
                     Case SNMP_DataType.SNMP_GUAGE32
+                        varBinds(i1) = New Snmp_pp.Vb(OID1, New Snmp_pp.Gauge32(CLng(s.Value)))
                     Case SNMP_DataType.SNMP_IPADDRESS_OBJ
                         Dim SNMPIPAddress As New Snmp_pp.IpAddress(CStr(s.Value))
                         varBinds(i1) = New Snmp_pp.Vb(OID1, SNMPIPAddress)
@@ -312,18 +320,20 @@ Partial Public Class SNMP_Info
     End Function
 
     ''' <summary>
-    ''' Sends one set request per value, in list order, through SNMPSet. R is replaced on every
-    ''' pass, so the caller sees only the last value's outcome, and an empty list returns a new,
-    ''' untouched SNMP_Data.
+    ''' Sends one set request per value, in list order, through SNMPSet. The caller gets the first
+    ''' failed value's outcome, else the last one's, and an empty list returns a new, untouched
+    ''' SNMP_Data.
     ''' </summary>
     Public Function SNMPSetArrayList(IPAddress As String, SNMPValues As List(Of SNMP_Data_Value), Cred As DeviceCredential, Timeout As Integer) As SNMP_Data
         Dim R As New SNMP_Data()
         Try
             Dim SNMP As New SNMP_Info
+            Dim Failed As SNMP_Data = Nothing
             For Each sValue In SNMPValues
                 R = SNMP.SNMPSet(IPAddress, Cred.CommunityWrite, Cred.ProtocolVersion, sValue.OID, sValue.Value, sValue.Datatype)
+                If Not R.Status AndAlso IsNothing(Failed) Then Failed = R
             Next
-            Return R
+            Return If(Failed, R)
         Catch ex As Exception
             R.Status = False
             R.StatusText = ex.Message

@@ -15,8 +15,8 @@ Partial Public Class SNMP_Info
         ' including SNMPGetNextArray, which does not set them.
         Org.Snmp.Snmp_pp.SnmpTarget.DefaultTimeout = timeout
         Org.Snmp.Snmp_pp.SnmpTarget.DefaultRetries = retry
+        Dim snmp As Org.Snmp.Snmp_pp.Snmp = Nothing
         Try
-            Dim snmp As Org.Snmp.Snmp_pp.Snmp
             snmp = New Org.Snmp.Snmp_pp.Snmp(False)
 
             Dim Addr As Org.Snmp.Snmp_pp.UdpAddress
@@ -80,7 +80,6 @@ Partial Public Class SNMP_Info
                         Dim vb As Org.Snmp.Snmp_pp.Vb = response(index)
                     Next
                 End If
-                snmp = Nothing
 
                 ' Status True with Value Nothing means the agent answered with no bindings.
                 pcArray.Status = True
@@ -96,6 +95,8 @@ Partial Public Class SNMP_Info
             pcArray.Status = False
             pcArray.StatusText = ex.Message
             Return pcArray
+        Finally
+            If Not IsNothing(snmp) Then snmp.Dispose()
         End Try
 
 
@@ -353,8 +354,8 @@ Partial Public Class SNMP_Info
     ''' then returns Nothing.
     ''' </summary>
     Public Function SNMPGetNextArray(ByVal ipaddress As String, ByVal writecommunity As String, ByVal version As Integer, ByVal snmpValues As ArrayList) As ArrayList
+        Dim snmp As Org.Snmp.Snmp_pp.Snmp = Nothing
         Try
-            Dim snmp As Org.Snmp.Snmp_pp.Snmp
             snmp = New Org.Snmp.Snmp_pp.Snmp(False)
 
 
@@ -448,6 +449,8 @@ Partial Public Class SNMP_Info
         Catch ex As Exception
 
             Return Nothing
+        Finally
+            If Not IsNothing(snmp) Then snmp.Dispose()
         End Try
 
     End Function
@@ -486,19 +489,18 @@ Partial Public Class SNMP_Info
         Try
             Dim getRand As Integer = FGGeneral.mdSyslogFunctions.getRandomInt(1, 254)
             'Return true if success
-            SNMPSet(device, writeCommunity, Version, "1.3.6.1.4.1.9.9.96.1.1.1.1.3." & getRand.ToString, 4, FGGeneral.SNMP_DataType.SNMP_INT)
-            SNMPSet(device, writeCommunity, Version, "1.3.6.1.4.1.9.9.96.1.1.1.1.4." & getRand.ToString, 3, FGGeneral.SNMP_DataType.SNMP_INT)
+            If Not SNMPSet(device, writeCommunity, Version, "1.3.6.1.4.1.9.9.96.1.1.1.1.3." & getRand.ToString, 4, FGGeneral.SNMP_DataType.SNMP_INT).Status Then Return False
+            If Not SNMPSet(device, writeCommunity, Version, "1.3.6.1.4.1.9.9.96.1.1.1.1.4." & getRand.ToString, 3, FGGeneral.SNMP_DataType.SNMP_INT).Status Then Return False
 
 
-            SNMPSet(device, writeCommunity, Version, "1.3.6.1.4.1.9.9.96.1.1.1.1.14." & getRand.ToString, 1, FGGeneral.SNMP_DataType.SNMP_INT)
+            If Not SNMPSet(device, writeCommunity, Version, "1.3.6.1.4.1.9.9.96.1.1.1.1.14." & getRand.ToString, 1, FGGeneral.SNMP_DataType.SNMP_INT).Status Then Return False
             ' Waits three seconds before reading the result column, so the device has time to act
             ' on the request.
             System.Threading.Thread.Sleep(3000)
             Dim snmpInfo As FGGeneral.SNMP_Data
             snmpInfo = getSNMP_Data(device, readCommunity, writeCommunity, "1.3.6.1.4.1.9.9.96.1.1.1.1.10." & getRand.ToString, Version)
-            ' True means only that the result column could be read, whatever value it held. The
-            ' value is printed, not checked.
-            If snmpInfo.Status Then
+            ' True means the copy state reads successful (3); it is also printed.
+            If snmpInfo.Status AndAlso CInt(snmpInfo.Value) = 3 Then
                 Console.WriteLine("Return Val " + snmpInfo.Value.ToString())
                 Return True
             Else

@@ -53,9 +53,9 @@ Partial Public Class SNMP_Info
                     datavaluelist.Add(datavalue)
                     datavalue = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.2.1.1." & IPSLA_Monitor.rttMonCtrlAdminIndex, FGGeneral.SNMP_DataType.Integer, IPSLA_Monitor.rttMonEchoAdminProtocol)
                     datavaluelist.Add(datavalue)
-                    datavalue = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.2.1.3." & IPSLA_Monitor.rttMonCtrlAdminIndex, FGGeneral.SNMP_DataType.String, IPSLA_Monitor.rttMonCtrlAdminTag)
+                    datavalue = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.1.1.3." & IPSLA_Monitor.rttMonCtrlAdminIndex, FGGeneral.SNMP_DataType.String, IPSLA_Monitor.rttMonCtrlAdminTag)
                     datavaluelist.Add(datavalue)
-                    datavalue = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.2.1.11." & IPSLA_Monitor.rttMonCtrlAdminIndex, FGGeneral.SNMP_DataType.IpAddress, IPSLA_Monitor.rttMonEchoAdminTartgetAddressString)
+                    datavalue = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.2.1.11." & IPSLA_Monitor.rttMonCtrlAdminIndex, FGGeneral.SNMP_DataType.String, IPSLA_Monitor.rttMonEchoAdminTartgetAddressString)
                     datavaluelist.Add(datavalue)
                     If Not IsNothing(IPSLA_Monitor.rttMonEchoAdminSourceAddress) Then
                         If (IPSLA_Monitor.rttMonEchoAdminSourceAddress.Length > 0) Then
@@ -174,10 +174,10 @@ Partial Public Class SNMP_Info
             SNMPSet(ipaddress, writeCommunity, version, "1.3.6.1.4.1.9.9.42.1.2.9.1.10." & monitorIndex, 3, FGGeneral.SNMP_DataType.Integer)
             ' The row is taken out of service (RowStatus 2) before it is destroyed (6).
             SNMPSet(ipaddress, writeCommunity, version, "1.3.6.1.4.1.9.9.42.1.2.1.1.9." & monitorIndex, 2, FGGeneral.SNMP_DataType.Integer)
-            SNMPSet(ipaddress, writeCommunity, version, "1.3.6.1.4.1.9.9.42.1.2.1.1.9." & monitorIndex, 6, FGGeneral.SNMP_DataType.Integer)
+            If Not SNMPSet(ipaddress, writeCommunity, version, "1.3.6.1.4.1.9.9.42.1.2.1.1.9." & monitorIndex, 6, FGGeneral.SNMP_DataType.Integer).Status Then Return False
             CiscoSaveRunningConfig(ipaddress, readCommunity, writeCommunity, version)
-            ' True only means no exception was thrown. The results of the three sets are not
-            ' inspected.
+            ' True means the device took the destroy set. The results of the first two sets and
+            ' of the save are not inspected.
             Return True
         Catch ex As Exception
             Return False
@@ -188,8 +188,9 @@ Partial Public Class SNMP_Info
     ''' Reads one OID with a single Get and returns its value as text.
     ''' </summary>
     Public Function SNMPGet(ByVal ipaddress As String, ByVal readcommunity As String, ByVal version As Integer, ByVal OID As String, Optional ByVal Timeout As Integer = 5000) As String
+        Dim snmpSession As Snmp = Nothing
         Try
-            Dim snmpSession As New Snmp(False)
+            snmpSession = New Snmp(False)
             Dim adres As New UdpAddress(ipaddress)
             Dim target As CTarget
             Dim o As Oid
@@ -230,6 +231,7 @@ Partial Public Class SNMP_Info
         Catch ex As Exception
             ' Any failure, including a timeout, yields an empty string, which callers cannot tell
             ' apart from a value that is really empty.
+            If Not IsNothing(snmpSession) Then snmpSession.Dispose()
             Return ""
         End Try
 
@@ -276,6 +278,7 @@ Partial Public Class SNMP_Info
         Catch ex As Exception
             Return Nothing
         Finally
+            If Not IsNothing(snmpSession) Then snmpSession.Dispose()
             snmpSession = Nothing
         End Try
     End Function
@@ -319,6 +322,7 @@ Partial Public Class SNMP_Info
 
             Return val
         Catch ex As Exception
+            If Not IsNothing(snmpSession) Then snmpSession.Dispose()
             Return 0
         End Try
     End Function

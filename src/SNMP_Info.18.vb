@@ -41,13 +41,16 @@ Partial Public Class SNMP_Info
 
                     Case onerow.OID.StartsWith("1.0.8802.1.1.2.1.3.7.1.2.")
 
-                        Dim lldpLocalPort As New SNMP_lldpLocPortTable
-                        ' Rows are created by columns 1 and 2; columns 3 and 4 only fill rows that
-                        ' already exist.
+                        ' Rows are created by column 1, or by column 2 for a port that column 1
+                        ' did not list; columns 3 and 4 only fill rows that already exist.
                         PortNum = result(result.Length - 1)
+                        Dim lldpLocalPort As SNMP_lldpLocPortTable = LLDPLocalPortTable.Find(Function(x) x.lldpLocPortNum = PortNum)
+                        If IsNothing(lldpLocalPort) Then
+                            lldpLocalPort = New SNMP_lldpLocPortTable
+                            lldpLocalPort.lldpLocPortNum = result(result.Length - 1)
+                            LLDPLocalPortTable.Add(lldpLocalPort)
+                        End If
                         lldpLocalPort.lldpLocPortIdSubtype = onerow.Value
-                        lldpLocalPort.lldpLocPortNum = result(result.Length - 1)
-                        LLDPLocalPortTable.Add(lldpLocalPort)
 
                     Case onerow.OID.StartsWith("1.0.8802.1.1.2.1.3.7.1.3.")
                         PortNum = result(result.Length - 1)
@@ -124,15 +127,13 @@ Partial Public Class SNMP_Info
                         ' them are dropped.
                         If Not IsNothing(lobPo) Then
                             If Not String.IsNullOrEmpty(onerow.Value) Then
-                                ' Subtype 4 holds raw MAC octets; the other subtypes are read as
-                                ' UTF-8 text from the Base64 form of Value, and invalid Base64
-                                ' throws and empties the whole result.
+                                ' Subtype 4 holds raw MAC octets; the other subtypes are kept as
+                                ' the text of Value.
                                 Select Case lobPo.lldpRemChassisIdSubtype
                                     Case 4
                                         lobPo.lldpRemChassisId = ByteToMacAddress(onerow.Raw)
                                     Case Else
-                                        Dim encoding As New UTF8Encoding
-                                        lobPo.lldpRemChassisId = encoding.GetString(Convert.FromBase64String(onerow.Value))
+                                        lobPo.lldpRemChassisId = CStr(onerow.Value)
                                 End Select
                             Else
                                 ' An empty value gives an empty string rather than Nothing.
@@ -324,9 +325,9 @@ Partial Public Class SNMP_Info
                                 list_result_managedAddress.RemoveRange(0, 5)
                                 address = String.Join(".", list_result_managedAddress.ToArray)
                         End Select
-                        ' Matching is by address text alone, so when one address is listed for
-                        ' several ports only the first row found is updated.
-                        remote_result = LLDPRemoteManAddrTable.Find(Function(x) x.lldpRemManAddr = address)
+                        ' Matching is by local port and address, so an address listed for several
+                        ' ports updates each port's row.
+                        remote_result = LLDPRemoteManAddrTable.Find(Function(x) x.lldpRemManAddr = address AndAlso x.lldpRemLocalPortNum = CInt(result_managedAddress(1)))
                         ' A value that cannot be read as an integer throws and the whole call
                         ' returns Nothing.
                         If Not IsNothing(remote_result) Then remote_result.lldpRemManAddrIfId = CInt(onerow.Value)
@@ -347,7 +348,7 @@ Partial Public Class SNMP_Info
                                 list_result_managedAddress.RemoveRange(0, 5)
                                 address = String.Join(".", list_result_managedAddress.ToArray)
                         End Select
-                        remote_result = LLDPRemoteManAddrTable.Find(Function(x) x.lldpRemManAddr = address)
+                        remote_result = LLDPRemoteManAddrTable.Find(Function(x) x.lldpRemManAddr = address AndAlso x.lldpRemLocalPortNum = CInt(result_managedAddress(1)))
                         If Not IsNothing(remote_result) Then remote_result.lldpRemManAddrOID = onerow.Value.ToString
 
                 End Select

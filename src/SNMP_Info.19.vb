@@ -148,9 +148,10 @@ Partial Public Class SNMP_Info
                         value = CStr(value)
 
                         ' oidPrevious is Nothing before the first response, so this check only
-                        ' applies from the second round on.
+                        ' applies from the second round on: an agent that answers with the OID
+                        ' it was asked after again ends the walk.
                         If Not IsNothing(oidPrevious) Then
-                            If Binding.ToString = oidPrevious.ToString Then
+                            If varBind.Oid.ToString = oidPrevious.ToString Then
                                 Exit Do
                             End If
                         End If
@@ -199,8 +200,8 @@ Partial Public Class SNMP_Info
         Catch ex As Snmp_pp.SnmpException
             ' Only errors raised outside the inner Try reach this handler, such as creating the
             ' session or disposing it. The inner Catch takes every exception from the walk itself.
-            Console.WriteLine("SnmpException:" + vbCrLf + "status : " + ex.ErrorStatus + vbCrLf + _
-                "index  : " + ex.ErrorIndex + vbCrLf + "message: " + ex.Message)
+            Console.WriteLine("SnmpException:" & vbCrLf & "status : " & ex.ErrorStatus & vbCrLf & _
+                "index  : " & ex.ErrorIndex & vbCrLf & "message: " & ex.Message)
             Return Nothing
         Catch ex As Exception
             Console.WriteLine(ex)
@@ -212,8 +213,8 @@ Partial Public Class SNMP_Info
         Try
             Dim oidPrevious As Oid = Nothing
             Dim ret = New List(Of FGGeneral.SNMP_Walk_Data)
-            ' Timeout goes into the shared SnmpTarget default, not into this walk alone. Callers
-            ' running at the same time with different timeouts overwrite each other's value.
+            ' Timeout also goes into the shared SnmpTarget default; this walk's own target takes
+            ' it and the retries below directly, so walks running at the same time keep theirs.
             SnmpTarget.DefaultTimeout = Timeout
             SnmpTarget.DefaultRetries = 2
             Dim target As New Snmp_pp.Snmp(False)
@@ -229,7 +230,7 @@ Partial Public Class SNMP_Info
                 ElseIf version = 3 Then
                     snmp_version = SnmpVersion.Ver3
                 End If
-                Dim Params As New Snmp_pp.CTarget(targetAddress, snmp_version, community, community)
+                Dim Params As New Snmp_pp.CTarget(targetAddress, snmp_version, community, community, 2, Timeout)
                 Dim Oid As New Snmp_pp.Oid(OIDSubTree)
                 Dim Binding As New Snmp_pp.Vb(Oid)
                 Dim request As New Snmp_pp.Pdu(Snmp_pp.PduType.GetNext, Binding)
@@ -317,7 +318,7 @@ Partial Public Class SNMP_Info
                     value = CStr(value)
 
                     If Not IsNothing(oidPrevious) Then
-                        If Binding.ToString = oidPrevious.ToString Then
+                        If varBind.Oid.ToString = oidPrevious.ToString Then
                             Exit Do
                         End If
                     End If
@@ -358,8 +359,8 @@ Partial Public Class SNMP_Info
             End Try
 
         Catch ex As Snmp_pp.SnmpException
-            Console.WriteLine("SnmpException:" + vbCrLf + "status : " + ex.ErrorStatus + vbCrLf + _
-                "index  : " + ex.ErrorIndex + vbCrLf + "message: " + ex.Message)
+            Console.WriteLine("SnmpException:" & vbCrLf & "status : " & ex.ErrorStatus & vbCrLf & _
+                "index  : " & ex.ErrorIndex & vbCrLf & "message: " & ex.Message)
             Return Nothing
         Catch ex As Exception
             Console.WriteLine(ex)

@@ -306,7 +306,7 @@ Partial Public Class SNMP_Info
 
     ''' <summary>
     ''' GetNext counterpart of getSNMP_Data. The agent answers with the first object after OID in
-    ''' MIB order, so the value may belong to a different OID than the one passed in.
+    ''' MIB order; the result's OID names that object.
     ''' </summary>
     Public Function getNextSNMP_Data(ByVal ipaddress As String, ByVal readcommunity As String, ByVal writeCommunity As String, ByVal OID As String, Optional ByVal version As Integer = 1) As SNMP_Data
         Dim mySNMPValue As New SNMP_Data
@@ -317,14 +317,16 @@ Partial Public Class SNMP_Info
             Try
                 snmp = New Snmp_pp.Snmp(False)
                 Dim targetAddress As UdpAddress = New UdpAddress(ipaddress)
-                ' The request is always sent as SNMPv1, whatever is passed in version.
-                Dim theversion As Snmp_pp.SnmpVersion = SnmpVersion.Ver1
+                ' version 2 selects Ver2; any other number sends SNMPv1.
+                Dim theversion As Snmp_pp.SnmpVersion = If(version = 2, SnmpVersion.Ver2, SnmpVersion.Ver1)
                 Dim ctarget As New CTarget(targetAddress, theversion, readcommunity, writeCommunity)
                 Dim strSNMP_Oid As Oid = New Oid(OID)
                 Dim vb As Vb = New Vb(strSNMP_Oid)
                 Dim TargetPdu As Pdu = New Pdu(Snmp_pp.PduType.GetNext, strSNMP_Oid)
                 Dim resultPdu As Pdu = snmp.Invoke(TargetPdu, ctarget)
                 Dim resultVb As Vb = resultPdu.Vbs(0)
+                ' The result names the object the agent answered with, not the OID asked after.
+                OID = resultVb.Oid.ToString
                 Dim flValue As Object = Nothing
                 Dim s As Snmp_pp.SnmpSyntax = resultVb.Value
                 Select Case s.SmiSyntax
@@ -374,8 +376,6 @@ Partial Public Class SNMP_Info
                 s = Nothing
                 'return value
                 mySNMPValue.Value = flValue
-                ' The OID stored here is the argument; the OID of the returned varbind is not
-                ' copied into the result.
                 mySNMPValue.OID = OID
                 mySNMPValue.Status = True
                 mySNMPValue.StatusText = "OK"

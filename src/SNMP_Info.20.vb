@@ -216,6 +216,7 @@ Partial Public Class SNMP_Info
 				Catch ex As Exception
 					If Not IsNothing(ex.InnerException) Then
 					End If
+					RaiseEvent ReturnError("Walk", "Error : " & ex.Message.ToString)
 					' If a failure happens mid-walk, the entries gathered so far are still
 					' returned; Nothing is returned only when none were gathered.
 					If CompleteTable.Count > 0 Then
@@ -236,8 +237,8 @@ Partial Public Class SNMP_Info
 		End Try
 	End Function
 	''' <summary>
-	''' Same walk as Walk, with the port and timeout set by the caller. Failures are reported
-	''' through ReturnError instead of the console.
+	''' Same walk as Walk, from the caller's OID, with the port and timeout set by the caller.
+	''' Failures are reported through ReturnError instead of the console.
 	''' </summary>
 	Public Function Walk2(ByVal ip As String, ByVal community As String, OID As String, version As Integer, Timeout As Integer, Optional Port As Integer = 161) As List(Of SNMP_Walk_Data)
 		'version = 1, 2 or 3
@@ -267,7 +268,7 @@ Partial Public Class SNMP_Info
 					End If
 					Dim ctarget As New CTarget(target, ver, community, community)
 
-					Dim oid2 As Oid = New Oid("1.3.6")
+					Dim oid2 As Oid = New Oid(OID)
 					Dim vb As New Vb(oid2)
 					Dim pdu As New Pdu(PduType.GetNext, vb)
 

@@ -14,13 +14,13 @@ Partial Public Class SNMP_Info
                 End If
                 s = New Org.Snmp.Snmp_pp.Snmp(True)
                 Dim user As Org.Snmp.Snmp_pp.USM = Org.Snmp.Snmp_pp.V3MP.Instance.Usm
-                Org.Snmp.Snmp_pp.V3MP.Instance.Usm.AddUsmUser("snmpv3user", Org.Snmp.Snmp_pp.AuthProtocol.SHA, Org.Snmp.Snmp_pp.PrivProtocol.DES, "<auth-password>", "<priv-password>")
+                Org.Snmp.Snmp_pp.V3MP.Instance.Usm.AddUsmUser(SNMP_V3User, Org.Snmp.Snmp_pp.AuthProtocol.SHA, Org.Snmp.Snmp_pp.PrivProtocol.DES, SNMP_V3AuthPassword, SNMP_V3PrivPassword)
 
                 Dim statusoid As Org.Snmp.Snmp_pp.Oid = New Org.Snmp.Snmp_pp.Oid("1.3.6.1.2.1.1.1.0")
 
                 Dim address = New Org.Snmp.Snmp_pp.UdpAddress(ipaddress)
                 Dim version1 = Org.Snmp.Snmp_pp.SnmpVersion.V3
-                Dim target = New Org.Snmp.Snmp_pp.UTarget(address, "snmpv3user", Org.Snmp.Snmp_pp.SecurityModel.USM)
+                Dim target = New Org.Snmp.Snmp_pp.UTarget(address, SNMP_V3User, Org.Snmp.Snmp_pp.SecurityModel.USM)
                 Dim requestpdu As Org.Snmp.Snmp_pp.Pdu = New Org.Snmp.Snmp_pp.Pdu(Org.Snmp.Snmp_pp.PduType.GET, statusoid)
                 requestpdu.SecurityLevel = Org.Snmp.Snmp_pp.SecurityLevel.AUTH_PRIV
                 Dim responsepdu As Org.Snmp.Snmp_pp.Pdu = s.Invoke(requestpdu, target)

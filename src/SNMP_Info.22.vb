@@ -298,8 +298,9 @@ Partial Public Class SNMP_Info
             Return SNMP_InterfaceList
         Catch ex As Exception
             ' Any exception outside the per-column Try blocks discards every interface gathered so
-            ' far, and no ReturnError is raised. Such exceptions include a null WalkData or OID,
-            ' or a failed parse in the ifDescr or ifType cases.
+            ' far and is reported through ReturnError. Such exceptions include a null WalkData or
+            ' OID, or a failed parse in the ifDescr or ifType cases.
+            RaiseEvent ReturnError("Error in WalkToInterface ", ex.Message)
             Return Nothing
         End Try
     End Function

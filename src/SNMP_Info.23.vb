@@ -45,11 +45,8 @@ Partial Public Class SNMP_Info
                                         ' text Value.
                                         rLldp.lldpRemChassisId = mdSyslogFunctions.ByteToMacAddress(Item.Raw)
                                     Case Else
-                                        Dim en As New System.Text.UTF8Encoding()
-                                        ' Every other subtype expects Value to be Base64 of the
-                                        ' octets. Text that is not Base64 makes FromBase64String
-                                        ' throw, and the function returns Nothing.
-                                        rLldp.lldpRemChassisId = en.GetString(Convert.FromBase64String(Item.Value))
+                                        ' Every other subtype is kept as the text of Value.
+                                        rLldp.lldpRemChassisId = Item.Value
                                 End Select
                             Else
                                 rLldp.lldpRemChassisId = ""

@@ -158,16 +158,14 @@ Partial Public Class SNMP_Info
                                 End Select
                             Catch ex1 As Exception
                                 ' After a failed Get, vv is Nothing. Numeric columns then convert
-                                ' it to 0, but ifDescr, ifPhysAddress and ifLastChange call
-                                ' ToString on it, which throws into the outer Catch and makes the
-                                ' whole call return Nothing.
+                                ' it to 0 and text columns to Nothing, so the interface is kept.
                                 vv = Nothing
                             End Try
                             Select Case CStr(arr_ItfStatus(j))
                                 Case "1.3.6.1.2.1.2.2.1.1"
                                     u.NodeIndex = CType(vv, Long)
                                 Case "1.3.6.1.2.1.2.2.1.2"
-                                    u.NodeDescr = vv.ToString
+                                    u.NodeDescr = CStr(vv)
                                 Case "1.3.6.1.2.1.2.2.1.3"
                                     u.NodeType = CType(vv, Integer)
                                 Case "1.3.6.1.2.1.2.2.1.4"
@@ -175,14 +173,14 @@ Partial Public Class SNMP_Info
                                 Case "1.3.6.1.2.1.2.2.1.5"
                                     u.NodeSpeed = CType(vv, Long)
                                 Case "1.3.6.1.2.1.2.2.1.6"
-                                    u.NodePhysAddress = vv.ToString
+                                    u.NodePhysAddress = CStr(vv)
 
                                 Case "1.3.6.1.2.1.2.2.1.7"
                                     u.NodeAdminStatus = CType(vv, Integer)
                                 Case "1.3.6.1.2.1.2.2.1.8"
                                     u.NodeOperStatus = CType(vv, Integer)
                                 Case "1.3.6.1.2.1.2.2.1.9"
-                                    u.NodeLastChange = vv.ToString
+                                    u.NodeLastChange = CStr(vv)
                                 Case "1.3.6.1.2.1.31.1.1.1.1"
                                     If IsNothing(vv) = False Then
                                         u.NodeIfName = CType(vv, String)
@@ -316,12 +314,11 @@ Partial Public Class SNMP_Info
                     For Each oItf In list_IfHighSpeed
                         Dim OID() As String = Split(oItf.OID, ".")
                         Dim IfIndex2 As Long = CLng(OID(OID.Length - 1))
-                        ' If no interface matches, the assignment below throws, and the Catch ends
-                        ' all remaining ifHighSpeed updates.
+                        ' A row with no matching interface is skipped.
                         Dim oSNMP_IfIndexOperationalStatus = list_IfInterfaces.Find(Function(oStatus) oStatus.NodeIndex = IfIndex2)
 
 
-                        If CType(oItf.Value, Long) < 100 Then
+                        If IsNothing(oSNMP_IfIndexOperationalStatus) OrElse CType(oItf.Value, Long) < 100 Then
                         Else
                             oSNMP_IfIndexOperationalStatus.NodeSpeed = CType(oItf.Value, Long) * 1000000
                         End If

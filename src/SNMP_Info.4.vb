@@ -33,7 +33,7 @@ Partial Public Class SNMP_Info
 
             Dim CiscoWalk As List(Of SNMP_Walk_Data)
 
-            CiscoWalk = SNMPGetArrayToWalkData(Ipaddress, Cred.CommunityRead, Cred.ProtocolVersion, CiscoString, 3000, 3)
+            CiscoWalk = SNMPGetArrayToWalkData(Ipaddress, Cred.CommunityRead, Cred.ProtocolVersion, CiscoString, timeout, 3)
 
             If Not IsNothing(CiscoWalk) Then
                 FINALCiscoVLANS.VLANS = CiscoWalk(0).Raw
@@ -144,12 +144,12 @@ Partial Public Class SNMP_Info
                 Try
                     result1 = agent.Invoke(ifNumberPdu, target)
                 Catch ex As Exception
-
+                    Throw
                 End Try
 
                 ' The ifNumber Get gates the whole query. If it failed, or its value is not an
-                ' SnmpInt32, these casts throw into the Catch below, which raises ReturnError and
-                ' returns Nothing.
+                ' SnmpInt32, the Catch below raises ReturnError with that error and returns
+                ' Nothing.
                 Dim nextVb As Vb = CType(result1.Vbs(0), Vb)
                 Dim value As SnmpSyntax = CType(nextVb.Value, SnmpSyntax)
                 Dim numberOfInterfaces As SnmpInt32 = CType(value, SnmpInt32)

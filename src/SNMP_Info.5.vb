@@ -67,13 +67,12 @@ Partial Public Class SNMP_Info
 
                 Try
 
-                    ' If this request fails, respPdu stays Nothing and reading Vbs(0) throws.
-                    ' The Catch below then reports the error and the function returns Nothing.
+                    ' If this request fails, the Catch below reports its error and the function
+                    ' returns Nothing.
                     respPdu = snmp.Invoke(reqPdu, target)
 
                 Catch ex As Exception
-                    'dont do anything with the exceptions
-
+                    Throw
                 End Try
 
                 Dim vb As Vb = respPdu.Vbs(0)
@@ -158,8 +157,9 @@ Partial Public Class SNMP_Info
                                                 End If
                                                 lngValue = lngValue & hexOutput & ":"
                                             Next i
-                                            ' Drops the colon added after the last byte.
-                                            lngValue = Left(lngValue, Len(lngValue) - 1)
+                                            ' Drops the colon added after the last byte; an empty
+                                            ' address stays "".
+                                            If b.Length > 0 Then lngValue = Left(lngValue, Len(lngValue) - 1)
                                         Else
                                             lngValue = s.ToString
                                         End If

@@ -159,15 +159,16 @@ Partial Public Class SNMP_Info
                             RaiseEvent ReturnError("Error in getSNMP_IfInterfaceCounter -" & ipaddress, ex.Message)
                             RaiseEvent ReturnError("Error in getSNMP_IfInterfaceCounter -" & ipaddress, "OID = " & oidstr)
                         End If
-                        ' Only an SnmpClassException sets intstatus. Any other exception is
-                        ' reported through ReturnError but leaves intstatus False, so the result
-                        ' still goes out as "Ok" with that field converted from Nothing.
+                        ' Any failed OID sets intstatus, so the result goes out with the error text
+                        ' and that field converted from Nothing.
                         intstatus = True
                         VarValue = Nothing
                     Catch ex As Exception
 
                         RaiseEvent ReturnError("Error in getSNMP_IfInterfaceCounter -" & ipaddress, ex.Message)
                         RaiseEvent ReturnError("Error in getSNMP_IfInterfaceCounter -" & ipaddress, "OID = " & oidstr)
+                        ErrorMessage = ex.Message
+                        intstatus = True
                     End Try
                     ' Values are stored by matching the OID string. Only the OIDs listed in
                     ' OidArray are ever fetched. Cases for other columns never match, and those
@@ -233,7 +234,7 @@ Partial Public Class SNMP_Info
                 If intstatus = False Then
                     ' NodeIfInUnknownProtos, NodeIfOutQlen and the NodeIfHC fields are passed on
                     ' but never fetched by this method. "Ok" and False mark a run in which no
-                    ' SnmpClassException occurred.
+                    ' OID failed.
                     RaiseEvent ReturnSNMPInOutAllCounters(MonitorTime, ipaddress, Ifinterface, _SNMP_IfIndexOperationalStatus.NodeIfInOctets, _SNMP_IfIndexOperationalStatus.NodeIfOutOctets, _SNMP_IfIndexOperationalStatus.NodeIfInUcastPkts, _SNMP_IfIndexOperationalStatus.NodeIfInNUcastPkts, _SNMP_IfIndexOperationalStatus.NodeIfInDiscards, _SNMP_IfIndexOperationalStatus.NodeIfInErrors, _SNMP_IfIndexOperationalStatus.NodeIfInUnknownProtos, _SNMP_IfIndexOperationalStatus.NodeIfOutUcastPkts, _SNMP_IfIndexOperationalStatus.NodeIfOutNUcastPkts, _SNMP_IfIndexOperationalStatus.NodeIfOutDiscards, _SNMP_IfIndexOperationalStatus.NodeIfOutErrors, _SNMP_IfIndexOperationalStatus.NodeIfOutQlen, False, 0, 0, 1, _SNMP_IfIndexOperationalStatus.NodeIfHCInOctets, _SNMP_IfIndexOperationalStatus.NodeIfHCInUcastPkts, _SNMP_IfIndexOperationalStatus.NodeIfHCInNUcastPkts, _SNMP_IfIndexOperationalStatus.NodeIfHCOutOctets, _SNMP_IfIndexOperationalStatus.NodeIfHCOutUcastPkts, _SNMP_IfIndexOperationalStatus.NodeIfHCOutNUcastPkts, _SNMP_IfIndexOperationalStatus.NodeAdminStatus, _SNMP_IfIndexOperationalStatus.NodeOperStatus, _SNMP_IfIndexOperationalStatus.NodeLastChange, "Ok", InterfaceType, _SNMP_IfIndexOperationalStatus.NodeSpeed)
 
                 Else

@@ -162,7 +162,8 @@ Partial Public Class SNMP_Info
                     Catch ex As Exception
                         RaiseEvent ReturnError("Error in getSNMP_IfInterfaceHighPerfCounter -" & ipaddress, ex.Message)
                         RaiseEvent ReturnError("Error in getSNMP_IfInterfaceHighPerfCounter -" & ipaddress, "OID = " & sy)
-
+                        errseen = ex.Message
+                        ErrorHappend = True
 
                     End Try
 

@@ -456,8 +456,8 @@ Partial Public Class SNMP_Info
                     End If
 
                     ' The CInt conversions below throw on a non-numeric value, which ends the
-                    ' whole walk and makes the function return Nothing. CBool turns any nonzero
-                    ' integer into True.
+                    ' whole walk and makes the function return Nothing. A TruthValue is True
+                    ' only for 1; 2 is false.
                     If splitstr2.Contains("1.3.6.1.4.1.9.9.42.1.2.1.1.1.") Then
                         ' rttMonCtrlAdminIndex
                         rttadmincoll.CtrlAdminIndex(CInt(splitstr)) = CInt(valsnmp.ToString)
@@ -484,13 +484,13 @@ Partial Public Class SNMP_Info
                         rttadmincoll.CtrlAdminTimeout(CInt(splitstr)) = CInt(valsnmp.ToString)
                     ElseIf splitstr2.Contains("1.3.6.1.4.1.9.9.42.1.2.1.1.8") Then
                         ' rttMonCtrlAdminVerifyData
-                        rttadmincoll.CtrlAdminVerifyData(CInt(splitstr)) = CBool(CInt(valsnmp.ToString))
+                        rttadmincoll.CtrlAdminVerifyData(CInt(splitstr)) = (CInt(valsnmp.ToString) = 1)
                     ElseIf splitstr2.Contains("1.3.6.1.4.1.9.9.42.1.2.1.1.9") Then
                         ' rttMonCtrlAdminStatus
                         rttadmincoll.CtrlAdminStatus(CInt(splitstr)) = CInt(valsnmp.ToString)
                     ElseIf splitstr2.Contains("1.3.6.1.4.1.9.9.42.1.2.1.1.10") Then
                         ' rttMonCtrlAdminmihnvgen
-                        rttadmincoll.CtrlADmihnNvgen(CInt(splitstr)) = CBool(CInt(valsnmp.ToString))
+                        rttadmincoll.CtrlADmihnNvgen(CInt(splitstr)) = (CInt(valsnmp.ToString) = 1)
                     End If
 
 

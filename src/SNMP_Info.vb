@@ -48,6 +48,13 @@ Partial Public Class SNMP_Info
             _GlobalRetries = value
         End Set
     End Property
+
+    ''' <summary>
+    ''' The SNMPv3 user and its SHA and DES passwords that getSNMP_SysDescrV3 sends.
+    ''' </summary>
+    Property SNMP_V3User As String = "snmpv3user"
+    Property SNMP_V3AuthPassword As String = "<auth-password>"
+    Property SNMP_V3PrivPassword As String = "<priv-password>"
     ''' <summary>
     ''' Any exception from the lookup gives an empty string instead of being raised.
     ''' </summary>

@@ -95,10 +95,10 @@ Partial Public Class SNMP_Info
                 Dim i As Integer
 
                 Try
-                    ' If the device does not answer, response stays Nothing. The next line then
-                    ' throws, and the outer handler reports it.
+                    ' If the device does not answer, the outer handler reports that error.
                     response = snmp.Invoke(request, target)
                 Catch ex As Exception
+                    Throw
                 End Try
 
                 vbx = response.Vbs(0)
@@ -133,8 +133,8 @@ Partial Public Class SNMP_Info
                                 vbx = response.Vbs(0)
                                 sx = vbx.Value
 
-                                ' Counters and gauges are read as Int64, so a Counter32 value up
-                                ' to 4294967295 keeps its full range. TimeTicks, Opaque and any
+                                ' Counters, gauges and TimeTicks are read as Int64, so a Counter32
+                                ' value up to 4294967295 keeps its full range. Opaque and any
                                 ' other syntax leave value Nothing.
                                 Select Case sx.SmiSyntax
                                     Case SmiSyntax.ASN_APP_COUNTER
@@ -184,9 +184,8 @@ Partial Public Class SNMP_Info
                                                 value = value & tmpstr & ":"
                                             Next
 
-                                            ' Drops the trailing colon. With zero bytes, Len is 0
-                                            ' and Left raises, so the catch leaves value Nothing.
-                                            value = Left(value, Len(value) - 1)
+                                            ' Drops the trailing colon; with zero bytes value stays "".
+                                            If byt.Length > 0 Then value = Left(value, Len(value) - 1)
                                         Else
                                             value = sxx.ToString()
 
@@ -196,6 +195,8 @@ Partial Public Class SNMP_Info
                                     Case SmiSyntax.ASN_OPAQUE
 
                                     Case SmiSyntax.ASN_TIMETICKS
+                                        Dim sxx As TimeTicks = sx
+                                        value = sxx.ValueAsInt64
 
                                 End Select
 
