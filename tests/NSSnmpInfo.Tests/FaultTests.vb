@@ -71,9 +71,12 @@ Public Class FaultTests
         Assert.Null(info.getProcessInfo(Ip, Read, 2, "no-such-process"))
         Dim port As Object() = Nothing
         AddHandler info.ReturnSNMPInOutAllCounters, Sub(time, ip, id, inOctets, outOctets, inUcast, inNUcast, inDiscards, inErrors, unknownProtos, outUcast, outNUcast, outDiscards, outErrors, qLen, failed, newUptime, oldUptime, version, hcIn, hcInUcast, hcInNUcast, hcOut, hcOutUcast, hcOutNUcast, admin, oper, lastChange, text, type, speed) port = {id, failed, text}
-        info.getSNMP_IfFibreChannelInterfaceCounter(Ip, Read, Write, 9, Date.Now)
-        Assert.Equal({9, True}, port.Take(2))
-        Assert.StartsWith("SNMP error status 2 at index", CStr(port(2)))
+        For Each counters As Action In {Sub() info.getSNMP_IfFibreChannelInterfaceCounter(Ip, Read, Write, 9, Date.Now), Sub() info.getSNMP_IfInterfaceCounter(Ip, Read, Write, 9, Date.Now, 1)}
+            port = Nothing
+            counters()
+            Assert.Equal({9, True}, port.Take(2))
+            Assert.StartsWith("SNMP error status 2 at index", CStr(port(2)))
+        Next
         Dim notWritable = info.SNMPSet(Ip, Write, 2, "1.3.6.1.2.1.1.1.0", "new description", SNMP_DataType.String)
         Assert.Equal({"False", "SNMP error status 17 at index 1"}, {notWritable.Status.ToString(), notWritable.StatusText})
     End Sub
@@ -111,7 +114,7 @@ Public Class FaultTests
     <Fact>
     Sub QnapStorageUnits()
         Dim info As New SNMP_Info
-        Assert.Equal({3L << 40, 3L << 30, 3L << 20, 3L << 10, 0L, 0L}, {"3 TB", "3 GB", "3 MB", "3 KB", "3 PB", "3"}.Select(Function(v) info.QNAP_StorageValue(v)))
+        Assert.Equal({3L << 40, 3L << 30, 3L << 20, 3L << 10, 0L, 0L, 1536L}, {"3 TB", "3 GB", "3 MB", "3 KB", "3 PB", "3", "1.5 KB"}.Select(Function(v) info.QNAP_StorageValue(v)))
     End Sub
 
 End Class

@@ -13,11 +13,13 @@ Public Class GetSetTests
         Assert.Equal(17L, cpu.Value)
         Assert.Equal("Gauge32", cpu.DataType)
         Dim nextValue = info.getNextSNMP_Data(Ip, Read, Write, "1.3.6.1.4.1.9.9.43.1.1.1")
-        Assert.Equal(360000L, nextValue.Value)
-        Assert.Equal("TimeTicks", nextValue.DataType)
+        Assert.Equal({"360000", "TimeTicks", "1.3.6.1.4.1.9.9.43.1.1.1.0"}, {CStr(nextValue.Value), nextValue.DataType, nextValue.OID})
+        ' SNMPv1 has no Counter64, so only version 2 reaches ifHCInOctets.
+        Dim hcIn = info.getNextSNMP_Data(Ip, Read, Write, "1.3.6.1.2.1.31.1.1.1.6", 2)
+        Assert.Equal({"Counter64", "1.3.6.1.2.1.31.1.1.1.6." & Interfaces().Keys.First()}, {hcIn.DataType, hcIn.OID})
         Assert.Equal("23", info.SNMPGet(Ip, Read, 1, "1.3.6.1.4.1.9.2.1.58.0"))
         Dim data = info.SNMPGetData(Ip, Read, 2, "1.3.6.1.4.1.24681.1.2.2.0")
-        Assert.Equal("2048 MB", data.Value)
+        Assert.Equal("2048.4 MB", data.Value)
         Assert.Equal("OctetString", data.DataType)
         Assert.Equal(360000L, info.SNMPGetTimeticks(Ip, Read, 1, RunningLastChanged))
     End Sub
@@ -55,7 +57,7 @@ Public Class GetSetTests
         Assert.Contains(whole, Function(w) w.OID = "1.3.6.1.4.1.9.9.43.1.1.3.0" AndAlso w.Value = "90000")
         ' This machine's objects change between two whole walks: each walk runs to the end of the view
         ' and names each object once, and both give the stand-in's fixed vendor objects alike.
-        Dim walked = info.Walk2(Ip, Read, "", 2, 3000)
+        Dim walked = info.Walk2(Ip, Read, "1.3.6", 2, 3000)
         For Each walk As List(Of SNMP_Walk_Data) In {whole, walked}
             Assert.Equal("endOfMibView", walk.Last().DataType)
             Assert.Equal(walk.Count - 1, walk.Select(Function(w) w.OID).Distinct().Count())
@@ -63,6 +65,9 @@ Public Class GetSetTests
         Dim vendor = Function(walk As List(Of SNMP_Walk_Data)) walk.Where(Function(w) w.OID.StartsWith("1.3.6.1.4.1.") AndAlso
             Not w.OID.StartsWith("1.3.6.1.4.1.2021.") AndAlso Not w.OID.StartsWith("1.3.6.1.4.1.8072.")).Select(Function(w) w.OID & " " & w.Value).ToList()
         Assert.Equal(vendor(whole), vendor(walked))
+        Dim systemGroup = info.Walk2(Ip, Read, "1.3.6.1.2.1.1", 1, 3000)
+        Assert.Contains(systemGroup, Function(w) w.OID = "1.3.6.1.2.1.1.5.0")
+        Assert.DoesNotContain(systemGroup, Function(w) w.OID.StartsWith("1.3.6.1.4.1."))
         Dim system = info.WalkToSystemInformation(info.WalkSubTree2(Ip, Read, 1, "1.3.6.1.2.1.1", 3000))
         Assert.Equal("1.3.6.1.4.1.8072.3.2.10", system.SysObjectID)
         Assert.Equal(Environment.MachineName, system.SysName)
@@ -84,6 +89,12 @@ Public Class GetSetTests
         Dim list As New List(Of SNMP_Data_Value) From {New SNMP_Data_Value(AdminStatus, SNMP_DataType.Int32, 1), New SNMP_Data_Value(ifAlias, SNMP_DataType.String, "")}
         Assert.True(info.SNMPSetArrayList(Ip, list, Cred(2), 3000).Status)
         Assert.Equal({"1", ""}, {info.SNMPGet(Ip, Read, 1, AdminStatus), info.SNMPGet(Ip, Read, 1, ifAlias)})
+        ' A refused first value is not hidden by a later one that succeeds.
+        list.Insert(0, New SNMP_Data_Value("1.3.6.1.2.1.1.1.0", SNMP_DataType.String, "read-only"))
+        Assert.False(info.SNMPSetArrayList(Ip, list, Cred(1), 3000).Status)
+        Const Speed As String = "1.3.6.1.2.1.2.2.1.5.1000"
+        Assert.True(info.SNMPSetArray(Ip, Write, 2, New ArrayList From {New SNMP_Data_Value(Speed, SNMP_DataType.SNMP_GUAGE32, 100000000)}).Status)
+        Assert.Equal("100000000", info.SNMPGet(Ip, Read, 1, Speed))
     End Sub
 
 End Class

@@ -14,12 +14,14 @@ Public Class InterfaceTests
         Dim info As New SNMP_Info
         Dim names = Interfaces()
         Dim lo = LoopbackIndex()
-        For Each list In {info.getSNMP_IfIndex(Ip, Read, Write, 2), info.getSNMP_FiberIfIndex(Ip, Read, Write, 1), info.getSNMP_IfIndexAll(Ip, Read, Write, 1)}
+        Dim all = info.getSNMP_IfIndexAll(Ip, Read, Write, 1)
+        For Each list In {info.getSNMP_IfIndex(Ip, Read, Write, 2), info.getSNMP_FiberIfIndex(Ip, Read, Write, 1), all}
             Dim rows = list.Cast(Of SNMP_IfIndexOperationalStatus)()
             Assert.Equal(names.Keys.Select(Function(k) CLng(k)), rows.Select(Function(r) r.NodeIndex))
             Assert.Equal(names.Values, rows.Select(Function(r) r.NodeDescr))
         Next
         Assert.Matches("^\d+ days \d+:\d\d:\d\d\.\d\d$", CType(info.getSNMP_FiberIfIndex(Ip, Read, Write, 1)(0), SNMP_IfIndexOperationalStatus).NodeLastChange)
+        Assert.Matches("^\d+$", CType(all(0), SNMP_IfIndexOperationalStatus).NodeLastChange)
         Dim walked = info.getSNMP_IfIndex2(Ip, Read, Write, 2)
         Assert.Equal(names.Values, walked.Select(Function(r) r.NodeIfName))
         Dim loopback = walked.Single(Function(r) r.NodeIndex = lo)

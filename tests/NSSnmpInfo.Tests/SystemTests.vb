@@ -37,6 +37,8 @@ Public Class SystemTests
         Dim v3 = info.getSNMP_SysDescrV3(Ip, Read, Write, 3)
         Assert.True(v3.Status, v3.StatusText)
         Assert.Equal(CStr(info.getSNMP_SysDescr(Ip, Read, Write).Value), CStr(v3.Value))
+        Dim wrongPassword As New SNMP_Info With {.SNMP_V3AuthPassword = "not-the-password", .SNMP_TimeOut = 500, .SNMP_Retry = 0}
+        Assert.False(wrongPassword.getSNMP_SysDescrV3(Ip, Read, Write, 3).Status)
     End Sub
 
     <Fact>

@@ -22,10 +22,10 @@ Public Class TableTests
     Sub J24_LldpNeighbours()
         Dim info As New SNMP_Info
         Assert.Equal({"1 eth0 uplink", "2 eth1 servers"}, info.getLLDPLocal(Ip, Read, 1).Select(Function(p) $"{p.lldpLocPortNum} {p.lldpLocPortId} {p.lldpLocPortDesc}"))
-        Dim expected = {"1 00:1A:2B:3C:4D:01 Gi1/0/24 GigabitEthernet1/0/24 core-sw1", "2 00:1A:2B:3C:4D:02 00:1A:2B:3C:4D:99 port 7 core-sw2"}
+        Dim expected = {"1 00:1A:2B:3C:4D:01 Gi1/0/24 GigabitEthernet1/0/24 core-sw1", "2 core-sw2.example 00:1A:2B:3C:4D:99 port 7 core-sw2"}
         Assert.Equal(expected, info.getLLDPRemote(Ip, Read, 2).Select(Function(r) $"{r.lldpRemLocalPortNum} {r.lldpRemChassisId} {r.lldpRemPortId} {r.lldpRemPortDesc} {r.lldpRemSysName}"))
         Dim walked = info.WalkToLLDP(info.WalkSubTree2(Ip, Read, 1, "1.0.8802.1.1.2.1.4.1", 3000))
-        Assert.Equal({"00:1A:2B:3C:4D:01 core-sw1 Cisco IOS Software", "00:1A:2B:3C:4D:02 core-sw2 Linux switch"}, walked.Select(Function(r) $"{r.lldpRemChassisId} {r.lldpRemSysName} {r.lldpRemSysdesc}"))
+        Assert.Equal({"00:1A:2B:3C:4D:01 core-sw1 Cisco IOS Software", "core-sw2.example core-sw2 Linux switch"}, walked.Select(Function(r) $"{r.lldpRemChassisId} {r.lldpRemSysName} {r.lldpRemSysdesc}"))
         Assert.Equal({"1 192.0.2.10 4 10101 1.3.6.1.2.1.2.2.1.1.10101", "2 192.0.2.11 4 10102 1.3.6.1.2.1.2.2.1.1.10102"},
             info.getLLDPRemoteManAddr(Ip, Cred(2), 3000).Select(Function(m) $"{m.lldpRemLocalPortNum} {m.lldpRemManAddr} {m.IpVersion} {m.lldpRemManAddrIfId} {m.lldpRemManAddrOID}"))
     End Sub

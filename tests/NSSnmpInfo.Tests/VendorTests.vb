@@ -105,6 +105,7 @@ Public Class VendorTests
         For Each written In info.WalkSubTree2(Ip, Read, 2, Copy & "3", 3000).Where(Function(w) w.Value = "4")
             info.SNMPSet(Ip, Write, 1, written.OID, 0, SNMP_DataType.SNMP_INT)
         Next
+        Assert.False(info.CiscoSaveRunningConfig(Ip, Read, Read, 1))
         Assert.True(info.CiscoSaveRunningConfig(Ip, Read, Write, 1))
         Dim row = info.WalkSubTree2(Ip, Read, 2, Copy & "3", 3000).Single(Function(w) w.Value = "4").OID.Split("."c).Last()
         Assert.Equal({"3", "1"}, {info.SNMPGet(Ip, Read, 1, Copy & "4." & row), info.SNMPGet(Ip, Read, 1, Copy & "14." & row)})
@@ -129,11 +130,12 @@ Public Class VendorTests
     Sub J22_IpSlaProbes()
         Dim info As New SNMP_Info
         Dim admin = info.getSNMP_rttMonCtrlAdminIndex(Ip, Read, 1).Cast(Of SNMP_rttMonCtrlAdminTable)().ToList()
-        Assert.Equal({"1 noc cGluZy1ndw== 60 True", "2 ops ZG5zLWNoZWNr 300 True"}, admin.Select(Function(r) $"{r.rttMonCtrlAdminIndex} {r.rttMonCtrlAdminOwner} {r.rttMonCtrlAdminTag} {r.rttMonCtrlAdminFrequency} {r.rttMonCtrlAdminNvgen}"))
+        ' TruthValue 2 is false.
+        Assert.Equal({"1 noc ping-gw 60 False False", "2 ops dns-check 300 True True"}, admin.Select(Function(r) $"{r.rttMonCtrlAdminIndex} {r.rttMonCtrlAdminOwner} {r.rttMonCtrlAdminTag} {r.rttMonCtrlAdminFrequency} {r.rttMonCtrlAdminVerifyData} {r.rttMonCtrlAdminNvgen}"))
         Assert.Equal(2, info.getSNMP_rttMonCtrilAdminTable(Ip, Read, Write).Count)
         Dim probes = info.getSNMP_rttMonCtrlAdminIndex2(Ip, Read, 2)
         Assert.Equal({"ping-gw", "dns-check"}, probes.Select(Function(p) p.rttMonCtrlAdminTag))
-        Assert.Equal({"True", "True"}, probes.Select(Function(p) p.rttMonCtrlAdminVerifyData.ToString()))
+        Assert.Equal({"False False", "True True"}, probes.Select(Function(p) $"{p.rttMonCtrlAdminVerifyData} {p.rttMonCtrlAdminNvgen}"))
         Dim latest = info.readLatestIPSLA_MonitorValue(Ip, Read, 1, 1)
         Assert.Equal({"True", "12"}, {latest.Status.ToString(), CStr(latest.Value)})
         Assert.Equal(3, info.getNextIPSLAIndex(Ip, Read, 1))
@@ -145,6 +147,13 @@ Public Class VendorTests
         Assert.Equal({198, 51, 100, 200}, info.SNMPGetData(Ip, Read, 2, "1.3.6.1.4.1.9.9.42.1.2.2.1.2.3").Raw.Select(Function(b) CInt(b)))
         Assert.Equal({"1", "probe-3"}, {info.SNMPGet(Ip, Read, 1, "1.3.6.1.4.1.9.9.42.1.2.1.1.9.3"), info.SNMPGet(Ip, Read, 1, "1.3.6.1.4.1.9.9.42.1.2.1.1.3.3")})
         Assert.Equal(4, info.getNextIPSLAIndex(Ip, Read, 2))
+        Dim dns As New SNMP_rttMonitor With {.rttMonEchoAdminProtocol = IPSLA_RTT_Monitor_Protocols.DNS_Lookup_Query, .rttMonCtrlAdminRttType = 8,
+            .rttMonEchoAdminTartgetAddressString = "www.example.org", .rttMonCtrlAdminTag = "dns-4", .rttMonCtrlAdminFrequency = 60}
+        Assert.Equal(4, info.setSNMP_IPSLA_Monitor(Ip, Read, Write, 2, dns).IPSLAIndex)
+        Assert.Equal({"dns-4", "www.example.org"}, {info.SNMPGet(Ip, Read, 1, "1.3.6.1.4.1.9.9.42.1.2.1.1.3.4"), info.SNMPGet(Ip, Read, 1, "1.3.6.1.4.1.9.9.42.1.2.2.1.11.4")})
+        ' The read community may not destroy the row.
+        Assert.False(info.clearSNMP_IPSLA_Monitor(Ip, Read, Read, 1, 4))
+        Assert.True(info.clearSNMP_IPSLA_Monitor(Ip, Read, Write, 1, 4))
         Assert.True(info.clearSNMP_IPSLA_Monitor(Ip, Read, Write, 1, 3))
         Assert.Equal(3, info.getNextIPSLAIndex(Ip, Read, 1))
     End Sub
