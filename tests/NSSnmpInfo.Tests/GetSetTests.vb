@@ -4,7 +4,7 @@ Public Class GetSetTests
     Private Const RunningLastChanged As String = "1.3.6.1.4.1.9.9.43.1.1.1.0"
 
     <Fact>
-    Sub J6_TypedGetAndGetNext()
+    Sub TypedGetAndGetNext()
         Dim info As New SNMP_Info
         Dim ifNumber = info.getSNMP_Data(Ip, Read, Write, "1.3.6.1.2.1.2.1.0")
         Assert.Equal(Interfaces().Count, CInt(ifNumber.Value))
@@ -25,7 +25,7 @@ Public Class GetSetTests
     End Sub
 
     <Fact>
-    Sub J7_ManyOidsInOneGetAndColumnsByGetNext()
+    Sub ManyOidsInOneGetAndColumnsByGetNext()
         Dim info As New SNMP_Info
         Dim values As New ArrayList From {
             New SNMP_Data_Value("1.3.6.1.2.1.1.5.0", SNMP_DataType.SNMP_STR),
@@ -47,7 +47,7 @@ Public Class GetSetTests
     End Sub
 
     <Fact>
-    Sub J8_Walks()
+    Sub Walks()
         Dim info As New SNMP_Info
         Dim names = Interfaces().Values.ToList()
         Assert.Equal(names, info.WalkSubTree(Ip, Read, 1, "1.3.6.1.2.1.2.2.1.2").Select(Function(w) w.Value))
@@ -74,7 +74,7 @@ Public Class GetSetTests
     End Sub
 
     <Fact>
-    Sub J9_SetsOfAnyOid()
+    Sub SetsOfAnyOid()
         Dim info As New SNMP_Info
         Const AdminStatus As String = "1.3.6.1.2.1.2.2.1.7.1000"
         Dim ifAlias = "1.3.6.1.2.1.31.1.1.1.18." & LoopbackIndex()

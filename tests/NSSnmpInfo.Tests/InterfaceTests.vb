@@ -3,14 +3,14 @@ Imports System.IO
 Public Class InterfaceTests
 
     <Fact>
-    Sub J10_InterfaceCountAndIndexes()
+    Sub InterfaceCountAndIndexes()
         Dim info As New SNMP_Info
         Assert.Equal(Interfaces().Keys.Max(), info.getSNMP_InterfaceCount(Ip, Read, Write))
         Assert.Equal(Interfaces().Keys, info.getSNMP_InterfaceIndexNumber(Ip, Read, Write, 2).Cast(Of Integer)())
     End Sub
 
     <Fact>
-    Sub J11_InterfaceInventory()
+    Sub InterfaceInventory()
         Dim info As New SNMP_Info
         Dim names = Interfaces()
         Dim lo = LoopbackIndex()
@@ -35,7 +35,7 @@ Public Class InterfaceTests
     End Sub
 
     <Fact>
-    Sub J12_TrafficCountersByEvents()
+    Sub TrafficCountersByEvents()
         Dim info As New SNMP_Info
         Dim lo = LoopbackIndex()
         Dim all As New List(Of Object())
@@ -60,7 +60,7 @@ Public Class InterfaceTests
     End Sub
 
     <Fact>
-    Sub J13_AliasEnableDisable()
+    Sub AliasEnableDisable()
         Dim info As New SNMP_Info
         Dim lo = LoopbackIndex()
         Assert.True(info.WriteInterfaceAlias(Ip, Write, 2, lo, "loopback uplink").Status)
@@ -72,7 +72,7 @@ Public Class InterfaceTests
     End Sub
 
     <Fact>
-    Sub J14_FibreChannelPorts()
+    Sub FibreChannelPorts()
         Dim info As New SNMP_Info
         Dim counters As Object() = Nothing
         AddHandler info.ReturnSNMPInOutAllCounters, Sub(time, ip, id, inOctets, outOctets, inUcast, inNUcast, inDiscards, inErrors, unknownProtos, outUcast, outNUcast, outDiscards, outErrors, qLen, failed, newUptime, oldUptime, version, hcIn, hcInUcast, hcInNUcast, hcOut, hcOutUcast, hcOutNUcast, admin, oper, lastChange, text, type, speed) counters = {id, inOctets, outOctets, inNUcast, outNUcast, failed, oper, admin, text, type}

@@ -3,7 +3,7 @@ Imports System.IO
 Public Class SystemTests
 
     <Fact>
-    Sub J1_UptimeWithRoundTripTime()
+    Sub UptimeWithRoundTripTime()
         Dim info As New SNMP_Info
         Dim raised As Long = -1
         Dim rtt As String = Nothing
@@ -20,7 +20,7 @@ Public Class SystemTests
     End Sub
 
     <Fact>
-    Sub J2_SystemStrings()
+    Sub SystemStrings()
         Dim info As New SNMP_Info
         Dim descr = info.getSNMP_SysDescr(Ip, Read, Write)
         Assert.True(descr.Status)
@@ -32,7 +32,7 @@ Public Class SystemTests
     End Sub
 
     <Fact>
-    Sub J3_SysDescrOverSnmpV3AuthPriv()
+    Sub SysDescrOverSnmpV3AuthPriv()
         Dim info As New SNMP_Info
         Dim v3 = info.getSNMP_SysDescrV3(Ip, Read, Write, 3)
         Assert.True(v3.Status, v3.StatusText)
@@ -42,14 +42,14 @@ Public Class SystemTests
     End Sub
 
     <Fact>
-    Sub J4_VendorFromSysObjectId()
+    Sub VendorFromSysObjectId()
         Dim info As New SNMP_Info
         Assert.Equal("Net-SNMP", info.getOIDName(CStr(info.getSNMP_SysObjectID(Ip, Read, Write, 1).Value)))
         Assert.Equal("Cisco", info.getOIDName("1.3.6.1.4.1.9.1.516"))
     End Sub
 
     <Fact>
-    Sub J5_WriteLocationContactAndName()
+    Sub WriteLocationContactAndName()
         Dim info As New SNMP_Info
         Dim name = CStr(CStr(info.getSNMP_SysName(Ip, Read, Write).Value))
         Try

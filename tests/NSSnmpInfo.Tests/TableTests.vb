@@ -4,7 +4,7 @@ Imports System.Net
 Public Class TableTests
 
     <Fact>
-    Sub J23_RoutesArpAndBridgeTables()
+    Sub RoutesArpAndBridgeTables()
         Dim info As New SNMP_Info
         ' /proc/net/route holds each destination as little-endian hex.
         Dim destinations = File.ReadAllLines("/proc/net/route").Skip(1).Select(Function(l) New IPAddress(Convert.ToUInt32(l.Split(ChrW(9))(1), 16)).ToString()).Distinct().OrderBy(Function(d) d)
@@ -19,7 +19,7 @@ Public Class TableTests
     End Sub
 
     <Fact>
-    Sub J24_LldpNeighbours()
+    Sub LldpNeighbours()
         Dim info As New SNMP_Info
         Assert.Equal({"1 eth0 uplink", "2 eth1 servers"}, info.getLLDPLocal(Ip, Read, 1).Select(Function(p) $"{p.lldpLocPortNum} {p.lldpLocPortId} {p.lldpLocPortDesc}"))
         Dim expected = {"1 00:1A:2B:3C:4D:01 Gi1/0/24 GigabitEthernet1/0/24 core-sw1", "2 core-sw2.example 00:1A:2B:3C:4D:99 port 7 core-sw2"}

@@ -3,7 +3,7 @@ Imports System.IO
 Public Class VendorTests
 
     <Fact>
-    Sub J15_CpuAndMemoryPerVendor()
+    Sub CpuAndMemoryPerVendor()
         Dim info As New SNMP_Info
         Assert.Equal({17L, 23L, 31L, 1048576L, 524288L}, {info.getSNMPCiscoCPU5Min(Ip, Read, Write, ""), info.getSNMPCiscoOldCPU5Min(Ip, Read, Write, ""),
             info.getSNMPCiscoWLC_CPU(Ip, Read, 1), info.getSNMPCiscoWLC_TotalMem(Ip, Read, 2), info.getSNMPCiscoWLC_FreeMem(Ip, Read, 1)})
@@ -30,7 +30,7 @@ Public Class VendorTests
     End Sub
 
     <Fact>
-    Sub J16_StorageAndDhcpUsage()
+    Sub StorageAndDhcpUsage()
         Dim info As New SNMP_Info
         Dim memory = info.getHostRessourcesStorageUsed(Ip, Read, "1", 1)
         Assert.True(memory.Status, memory.StatusText)
@@ -44,7 +44,7 @@ Public Class VendorTests
     End Sub
 
     <Fact>
-    Sub J17_MonitorDiscovery()
+    Sub MonitorDiscovery()
         Dim info As New SNMP_Info
         Dim host = info.DiscoverHostResouces(Ip, Read, 1).Cast(Of SNMPMonitorConfiguration)().ToList()
         Dim cpus = info.getHostRessources_CPU_OIDS(Ip, Read, 1).Count
@@ -64,7 +64,7 @@ Public Class VendorTests
     End Sub
 
     <Fact>
-    Sub J18_Processes()
+    Sub Processes()
         Dim info As New SNMP_Info
         ' Processes come and go (snmpd forks too): a process is matched by its pid, the agent and pid 1.
         Dim snmpd = Process.GetProcessesByName("snmpd").Select(Function(p) p.Id).ToList()
@@ -75,7 +75,7 @@ Public Class VendorTests
     End Sub
 
     <Fact>
-    Sub J19_HardwareHealthAndInventory()
+    Sub HardwareHealthAndInventory()
         Dim info As New SNMP_Info
         Dim c = Cred(1)
         Assert.Equal({"3", "3", "4", "3", "4", "3", "3"}, {info.getSNMPHWH_Dell_iDrac_CPU(Ip, c, "1.1").Value, info.getSNMPHWH_Dell_iDrac_Mem(Ip, c, "2").Value,
@@ -90,7 +90,7 @@ Public Class VendorTests
     End Sub
 
     <Fact>
-    Sub J20_CiscoConfiguration()
+    Sub CiscoConfiguration()
         Dim info As New SNMP_Info
         Assert.Equal({180000L, 360000L, 90000L}, {info.getSNMPCiscoRunningLastSaved(Ip, Read, 1), info.getSNMPCiscoRunningLastChanged(Ip, Read, 2), info.getSNMPCiscoStartupLastChanged(Ip, Read, 1)})
         Const ToServer As String = "1.3.6.1.4.1.9.2.1.55.127.0.0.1"
@@ -112,7 +112,7 @@ Public Class VendorTests
     End Sub
 
     <Fact>
-    Sub J21_CiscoVlans()
+    Sub CiscoVlans()
         Dim info As New SNMP_Info
         Dim vlans = info.getSNMP_CiscoTrunkVLANS(Ip, Cred(2), 10101, 3000)
         Assert.Equal({128, 128, 128, 128}, {vlans.VLANS.Length, vlans.VLANS2K.Length, vlans.VLANS3K.Length, vlans.VLANS4K.Length})
@@ -127,7 +127,7 @@ Public Class VendorTests
     End Sub
 
     <Fact>
-    Sub J22_IpSlaProbes()
+    Sub IpSlaProbes()
         Dim info As New SNMP_Info
         Dim admin = info.getSNMP_rttMonCtrlAdminIndex(Ip, Read, 1).Cast(Of SNMP_rttMonCtrlAdminTable)().ToList()
         ' TruthValue 2 is false.
