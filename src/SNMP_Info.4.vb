@@ -2,7 +2,6 @@ Imports Org.Snmp
 Imports Org.Snmp.Snmp_pp
 
 Imports FGGeneral
-Imports SnmpComp
 
 Partial Public Class SNMP_Info
 

@@ -4,7 +4,6 @@ Imports Org.Snmp.Snmp_pp
 Imports System.Net
 Imports Microsoft.VisualBasic
 Imports System.Threading
-Imports System.Data.SqlClient
 Partial Public Class SNMP_Info
 
 

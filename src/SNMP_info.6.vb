@@ -1,15 +1,10 @@
-Imports Org.Snmp4net
 Imports Org.Snmp.Snmp_pp
-Imports Tamir.SharpSsh
-Imports System.Data.SqlClient
-Imports System.Management
 
 
 Imports System.Net
 Imports System.Net.NetworkInformation
 Imports System.Net.Sockets
 
-Imports System.DirectoryServices
 Imports FGGeneral
 
 
