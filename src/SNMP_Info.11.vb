@@ -519,7 +519,7 @@ Partial Public Class SNMP_Info
                 Dim target_ver As Org.Snmp.Snmp_pp.SnmpVersion
                 ' This request always goes out as SNMPv1, whatever version the device is
                 ' configured for.
-                target_ver = Org.Snmp.Snmp_pp.SnmpVersion.SNMPv1
+                target_ver = Org.Snmp.Snmp_pp.SnmpVersion.Ver1
                 Dim SnmpTarget As Org.Snmp.Snmp_pp.CTarget = New Org.Snmp.Snmp_pp.CTarget(target_addr, target_ver, readcommunity, writecommunity)
 
                 ' Make a SNMP request (GET).

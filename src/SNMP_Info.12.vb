@@ -19,7 +19,7 @@ Partial Public Class SNMP_Info
                 Dim SNMP_udp As UdpAddress = New UdpAddress(IPAddress)
                 ' The OID parameter is ignored here and in the other fixed-OID getters; each
                 ' queries its own hard-coded OID with a fixed version value.
-                Dim Version As SnmpVersion = 0
+                Dim Version As SnmpVersion = SnmpVersion.Ver1
                 Dim snmp_Target As CTarget = New CTarget(SNMP_udp, Version, readcommunity, writecommunity)
                 Dim snmp_Oid As Oid = New Oid("1.3.6.1.4.1.24681.1.2.2.0")
                 Dim snmp_vb As Vb = New Vb(snmp_Oid)
@@ -73,7 +73,7 @@ Partial Public Class SNMP_Info
             Try
                 SnmpObj = New Snmp_pp.Snmp(False)
                 Dim SNMP_udp As UdpAddress = New UdpAddress(IPAddress)
-                Dim Version As SnmpVersion = 0
+                Dim Version As SnmpVersion = SnmpVersion.Ver1
                 Dim snmp_Target As CTarget = New CTarget(SNMP_udp, Version, readcommunity, writecommunity)
                 Dim snmp_Oid As Oid = New Oid("1.3.6.1.4.1.24681.1.2.3.0") ' Free memory
                 Dim snmp_vb As Vb = New Vb(snmp_Oid)
@@ -121,7 +121,7 @@ Partial Public Class SNMP_Info
             Try
                 SnmpObj = New Snmp_pp.Snmp(False)
                 Dim SNMP_udp As UdpAddress = New UdpAddress(IPAddress)
-                Dim Version As SnmpVersion = 0
+                Dim Version As SnmpVersion = SnmpVersion.Ver1
                 Dim snmp_Target As CTarget = New CTarget(SNMP_udp, Version, readcommunity, writecommunity)
                 Dim snmp_Oid As Oid = New Oid("1.3.6.1.4.1.9.9.48.1.1.1.5.1") ' Used Memory
                 Dim snmp_vb As Vb = New Vb(snmp_Oid)
@@ -163,7 +163,7 @@ Partial Public Class SNMP_Info
             Try
                 SnmpObj = New Snmp_pp.Snmp(False)
                 Dim SNMP_udp As UdpAddress = New UdpAddress(IPAddress)
-                Dim Version As SnmpVersion = 0
+                Dim Version As SnmpVersion = SnmpVersion.Ver1
                 Dim snmp_Target As CTarget = New CTarget(SNMP_udp, Version, readcommunity, writecommunity)
                 Dim snmp_Oid As Oid = New Oid("1.3.6.1.4.1.9.2.1.8.0")
                 Dim snmp_vb As Vb = New Vb(snmp_Oid)
@@ -204,7 +204,7 @@ Partial Public Class SNMP_Info
             Try
                 SnmpObj = New Snmp_pp.Snmp(False)
                 Dim SNMP_udp As UdpAddress = New UdpAddress(IPAddress)
-                Dim Version As SnmpVersion = 0
+                Dim Version As SnmpVersion = SnmpVersion.Ver1
                 Dim snmp_Target As CTarget = New CTarget(SNMP_udp, Version, readcommunity, writecommunity)
                 Dim snmp_Oid As Oid = New Oid("1.3.6.1.4.1.9.3.6.6.0")
                 Dim snmp_vb As Vb = New Vb(snmp_Oid)
@@ -301,7 +301,7 @@ Partial Public Class SNMP_Info
             Try
                 SnmpObj = New Snmp_pp.Snmp(False)
                 Dim SNMP_udp As UdpAddress = New UdpAddress(IPAddress)
-                Dim Version As SnmpVersion = 0
+                Dim Version As SnmpVersion = SnmpVersion.Ver1
                 Dim snmp_Target As CTarget = New CTarget(SNMP_udp, Version, readcommunity, writecommunity)
                 Dim snmp_Oid As Oid = New Oid("1.3.6.1.4.1.9.9.48.1.1.1.6.1") ' Free Memory
                 Dim snmp_vb As Vb = New Vb(snmp_Oid)

@@ -29,9 +29,9 @@ Partial Public Class SNMP_Info
             ' Only 1 and 2 are mapped. The same community string is passed as both read and write
             ' community below.
             If (version = 1) Then
-                variety = Snmp_pp.SnmpVersion.v1
+                variety = Snmp_pp.SnmpVersion.Ver1
             ElseIf version = 2 Then
-                variety = Snmp_pp.SnmpVersion.v2c
+                variety = Snmp_pp.SnmpVersion.Ver2
             End If
 
             ' One binding slot per requested value, in request order. An empty list gives an empty
@@ -148,7 +148,7 @@ Partial Public Class SNMP_Info
                 Select Case syntax.SmiSyntax
                     ' Each conversion has its own Try, so a failed cast leaves only this value
                     ' empty and the loop continues.
-                    Case Snmp_pp.SmiSyntax.SMI_SYNTAX_CNTR32 'UINT32 CounterSmi
+                    Case Snmp_pp.SmiSyntax.Counter32 'UINT32 CounterSmi
 
                         Try
                             Dim vCount32 As Org.Snmp.Snmp_pp.Counter32 = syntax
@@ -160,7 +160,7 @@ Partial Public Class SNMP_Info
 
                         End Try
 
-                    Case Snmp_pp.SmiSyntax.SMI_SYNTAX_CNTR64 'UINT64 CounterSmi
+                    Case Snmp_pp.SmiSyntax.Counter64 'UINT64 CounterSmi
                         Try
                             Dim vCount64 As Org.Snmp.Snmp_pp.Counter64 = syntax
                             objuint = CLng(objuint)
@@ -168,7 +168,7 @@ Partial Public Class SNMP_Info
                         Catch ex As Exception
 
                         End Try
-                    Case Snmp_pp.SmiSyntax.SMI_SYNTAX_GAUGE32
+                    Case Snmp_pp.SmiSyntax.Gauge32
                         Try
                             Dim vTemp As Org.Snmp.Snmp_pp.Gauge32 = syntax
                             objuint = CLng(objuint)
@@ -176,7 +176,7 @@ Partial Public Class SNMP_Info
                         Catch ex As Exception
 
                         End Try
-                    Case Snmp_pp.SmiSyntax.SMI_SYNTAX_INT32
+                    Case Snmp_pp.SmiSyntax.Integer
                         Try
                             Dim vTemp As Org.Snmp.Snmp_pp.SnmpInt32 = syntax
                             objuint = CLng(objuint)
@@ -184,7 +184,7 @@ Partial Public Class SNMP_Info
                         Catch ex As Exception
 
                         End Try
-                    Case Snmp_pp.SmiSyntax.SMI_SYNTAX_IPADD
+                    Case Snmp_pp.SmiSyntax.IpAddress
                         Try
                             Dim vTemp As Org.Snmp.Snmp_pp.IpAddress = syntax
                             objuint = CStr(objuint)
@@ -192,7 +192,7 @@ Partial Public Class SNMP_Info
                         Catch ex As Exception
 
                         End Try
-                    Case Snmp_pp.SmiSyntax.SMI_SYNTAX_OCTETS
+                    Case Snmp_pp.SmiSyntax.OctetString
                         Try
                             Dim vtemp As Org.Snmp.Snmp_pp.OctetStr = syntax
                             Dim oid As String = local_oid.Oid.ToString()
@@ -203,7 +203,7 @@ Partial Public Class SNMP_Info
                         Catch ex As Exception
 
                         End Try
-                    Case Snmp_pp.SmiSyntax.SMI_SYNTAX_TIMETICKS
+                    Case Snmp_pp.SmiSyntax.TimeTicks
                         Try
                             Dim vTemp As Org.Snmp.Snmp_pp.TimeTicks = syntax
                             objuint = CLng(objuint)
@@ -211,7 +211,7 @@ Partial Public Class SNMP_Info
                         Catch ex As Exception
 
                         End Try
-                    Case Snmp_pp.SmiSyntax.SMI_SYNTAX_OID
+                    Case Snmp_pp.SmiSyntax.ObjectIdentifier
                         Try
                             Dim vTemp As Org.Snmp.Snmp_pp.Oid = syntax
                             objuint = vTemp.ToString
@@ -219,9 +219,9 @@ Partial Public Class SNMP_Info
 
                         End Try
                     Case Snmp_pp.SmiSyntax.SMI_SYNTAX_BITS
-                    Case Snmp_pp.SmiSyntax.SMI_SYNTAX_EOM
-                    Case Snmp_pp.SmiSyntax.SMI_SYNTAX_NOSUCHINSTANCE
-                    Case Snmp_pp.SmiSyntax.SMI_SYNTAX_OPAQUE
+                    Case Snmp_pp.SmiSyntax.endOfMibView
+                    Case Snmp_pp.SmiSyntax.noSuchInstance
+                    Case Snmp_pp.SmiSyntax.Opaque
                 End Select
                 ' Every value leaves here as a string, whatever its SNMP type.
                 objuint = CStr(objuint)
@@ -311,7 +311,7 @@ Partial Public Class SNMP_Info
                     snmpIfInd.NodeType = CInt(retval(1).Value.ToString())
 
                     Dim addr As Org.Snmp.Snmp_pp.OctetStr
-                    If retval(4).Value.SmiSyntax() = Snmp_pp.SmiSyntax.SMI_SYNTAX_OCTETS Then
+                    If retval(4).Value.SmiSyntax() = Snmp_pp.SmiSyntax.OctetString Then
                         addr = CType(retval(4).Value, Org.Snmp.Snmp_pp.OctetStr)
                         ' An empty address leaves NodePhysAddress unset rather than empty.
                         If addr.Length > 0 Then
@@ -371,9 +371,9 @@ Partial Public Class SNMP_Info
             strCommunity = writecommunity
 
             If (version = 1) Then
-                variety = Snmp_pp.SnmpVersion.v1
+                variety = Snmp_pp.SnmpVersion.Ver1
             ElseIf version = 2 Then
-                variety = Snmp_pp.SnmpVersion.v2c
+                variety = Snmp_pp.SnmpVersion.Ver2
             End If
 
             Dim vars(snmpValues.Count - 1) As Org.Snmp.Snmp_pp.Vb

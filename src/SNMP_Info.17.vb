@@ -203,9 +203,9 @@ Partial Public Class SNMP_Info
 
             ' Only versions 1 and 2 are mapped. Any other value leaves snmpVer at its default.
             If (version = 1) Then
-                snmpVer = SnmpVersion.V1
+                snmpVer = SnmpVersion.Ver1
             ElseIf (version = 2) Then
-                snmpVer = SnmpVersion.V2
+                snmpVer = SnmpVersion.Ver2
             End If
 
             ' Timeout is passed straight to the target. The read community is used for the Get.
@@ -249,9 +249,9 @@ Partial Public Class SNMP_Info
             Dim adres As UdpAddress = New UdpAddress(ipaddress), target As CTarget, o As Oid, requestPdu As Pdu, varBind As Vb, responsePdu As Pdu
             Dim snmpVer As SnmpVersion
             If (version = 1) Then
-                snmpVer = SnmpVersion.V1
+                snmpVer = SnmpVersion.Ver1
             ElseIf (version = 2) Then
-                snmpVer = SnmpVersion.V2
+                snmpVer = SnmpVersion.Ver2
             End If
             target = New CTarget(adres, snmpVer, readcommunity, "", 3, Timeout)
             o = New Oid(OID)
@@ -292,7 +292,7 @@ Partial Public Class SNMP_Info
             snmpSession = New Snmp(False)
             Dim adres As UdpAddress = New UdpAddress(ipaddress), target As CTarget, o As Oid, requestPdu As Pdu, varBind As Vb, responsePdu As Pdu
             Dim snmpVer As SnmpVersion
-            If version = 1 Then snmpVer = SnmpVersion.V1 Else If version = 2 Then snmpVer = SnmpVersion.V2
+            If version = 1 Then snmpVer = SnmpVersion.Ver1 Else If version = 2 Then snmpVer = SnmpVersion.Ver2
             target = New CTarget(adres, snmpVer, readcommunity, "", 3, Timeout)
             o = New Oid(OID)
             varBind = New Vb(o)

@@ -44,7 +44,7 @@ Partial Public Class SNMP_Info
                         Dim obj As SnmpSyntax = varBind.Value
                         Dim value As Object = Nothing
                         Select Case obj.SmiSyntax
-                            Case SmiSyntax.SMI_COUNTER32
+                            Case SmiSyntax.Counter32
                                 Try
                                     Dim co32 As Counter32 = obj
                                     ' value starts as Nothing, which late-bound addition treats as
@@ -52,7 +52,7 @@ Partial Public Class SNMP_Info
                                     value += co32.ValueAsInt64
                                 Catch ex As Exception
                                 End Try
-                            Case SmiSyntax.SMI_COUNTER64
+                            Case SmiSyntax.Counter64
                                 Try
                                     Dim co64 As Counter64 = obj
                                     value += co64.ValueAsInt64
@@ -60,29 +60,29 @@ Partial Public Class SNMP_Info
                                 Catch ex As Exception
                                 End Try
 
-                            Case SmiSyntax.SMI_GAUGE32
+                            Case SmiSyntax.Gauge32
                                 Try
                                     Dim co32 As Gauge32 = obj
                                     value += co32.ValueAsInt64
 
                                 Catch ex As Exception
                                 End Try
-                            Case SmiSyntax.SMI_INTEGER
+                            Case SmiSyntax.Integer
                                 Try
                                     Dim siofinfo As SnmpInt32 = obj
                                     value += siofinfo.Value
                                 Catch ex As Exception
 
                                 End Try
-                            Case SmiSyntax.SMI_IP_ADDRESS
+                            Case SmiSyntax.IpAddress
                                 Try
                                     Dim ipa As IpAddress = obj
                                     value = value & ipa.ToString
                                 Catch ex As Exception
                                 End Try
-                            Case SmiSyntax.SMI_OCTET_STRING,
-                                SmiSyntax.SMI_NOSUCHOBJECT,
-                                SmiSyntax.SMI_NOSUCHINSTANCE
+                            Case SmiSyntax.OctetString,
+                                SmiSyntax.noSuchObject,
+                                SmiSyntax.noSuchInstance
                                 Try
                                     Dim os As OctetStr = obj
                                     Dim strOID = varBind.Oid.ToString
@@ -123,23 +123,23 @@ Partial Public Class SNMP_Info
                                 Catch ex As Exception
                                 End Try
 
-                            Case SmiSyntax.SMI_TIMETICKS
+                            Case SmiSyntax.TimeTicks
                                 Try
                                     Dim ti As TimeTicks = obj
                                     value += ti.ValueAsInt64
                                 Catch ex As Exception
                                 End Try
-                            Case SmiSyntax.SMI_OID
+                            Case SmiSyntax.ObjectIdentifier
                                 Try
                                     Dim ipa As Oid = obj
                                     value = ipa.ToString
 
                                 Catch ex As Exception
                                 End Try
-                            Case SmiSyntax.SMI_NSAPADDRESS 'there is no explicit support
-                            Case SmiSyntax.SMI_OPAQUE
-                            Case SmiSyntax.SMI_UINTEGER_32
-                            Case SmiSyntax.SMI_ENDOFMIBVIEW
+                            Case SmiSyntax.NsapAddress 'there is no explicit support
+                            Case SmiSyntax.Opaque
+                            Case SmiSyntax.UInteger32
+                            Case SmiSyntax.endOfMibView
                             Case Else
                         End Select
 
@@ -161,9 +161,8 @@ Partial Public Class SNMP_Info
                         wcd.DataType = obj.SmiSyntax.ToString
                         wcd.Value = value
 
-                        ' An entry whose syntax code is 130 ends the walk without being added to
-                        ' the result.
-                        If CInt(obj.SmiSyntax) = 130 Then
+                        ' An endOfMibView entry ends the walk without being added to the result.
+                        If obj.SmiSyntax = SmiSyntax.endOfMibView Then
                             Exit Do
                         End If
 
@@ -241,13 +240,13 @@ Partial Public Class SNMP_Info
                     Dim value As Object = Nothing
                     Dim value_raw() As Byte = Nothing
                     Select Case obj.SmiSyntax
-                        Case SmiSyntax.SMI_COUNTER32
+                        Case SmiSyntax.Counter32
                             Try
                                 Dim co32 As Counter32 = obj
                                 value += co32.ValueAsInt64
                             Catch ex As Exception
                             End Try
-                        Case SmiSyntax.SMI_COUNTER64
+                        Case SmiSyntax.Counter64
                             Try
                                 Dim co64 As Counter64 = obj
                                 value += co64.ValueAsInt64
@@ -255,29 +254,29 @@ Partial Public Class SNMP_Info
                             Catch ex As Exception
                             End Try
 
-                        Case SmiSyntax.SMI_GAUGE32
+                        Case SmiSyntax.Gauge32
                             Try
                                 Dim co32 As Gauge32 = obj
                                 value += co32.ValueAsInt64
 
                             Catch ex As Exception
                             End Try
-                        Case SmiSyntax.SMI_INTEGER
+                        Case SmiSyntax.Integer
                             Try
                                 Dim siofinfo As SnmpInt32 = obj
                                 value += siofinfo.Value
                             Catch ex As Exception
 
                             End Try
-                        Case SmiSyntax.SMI_IP_ADDRESS
+                        Case SmiSyntax.IpAddress
                             Try
                                 Dim ipa As IpAddress = obj
                                 value = value & ipa.ToString
                             Catch ex As Exception
                             End Try
-                        Case SmiSyntax.SMI_OCTET_STRING,
-                            SmiSyntax.SMI_NOSUCHOBJECT,
-                            SmiSyntax.SMI_NOSUCHINSTANCE
+                        Case SmiSyntax.OctetString,
+                            SmiSyntax.noSuchObject,
+                            SmiSyntax.noSuchInstance
                             Try
                                 Dim os As OctetStr = obj
                                 Dim strOID = varBind.Oid.ToString
@@ -293,23 +292,23 @@ Partial Public Class SNMP_Info
                             Catch ex As Exception
                             End Try
 
-                        Case SmiSyntax.SMI_TIMETICKS
+                        Case SmiSyntax.TimeTicks
                             Try
                                 Dim ti As TimeTicks = obj
                                 value += ti.ValueAsInt64
                             Catch ex As Exception
                             End Try
-                        Case SmiSyntax.SMI_OID
+                        Case SmiSyntax.ObjectIdentifier
                             Try
                                 Dim rep As Oid = obj
                                 value = rep.ToString
 
                             Catch ex As Exception
                             End Try
-                        Case SmiSyntax.SMI_NSAPADDRESS 'there is no explicit support
-                        Case SmiSyntax.SMI_OPAQUE
-                        Case SmiSyntax.SMI_UINTEGER_32
-                        Case SmiSyntax.SMI_ENDOFMIBVIEW
+                        Case SmiSyntax.NsapAddress 'there is no explicit support
+                        Case SmiSyntax.Opaque
+                        Case SmiSyntax.UInteger32
+                        Case SmiSyntax.endOfMibView
                         Case Else
                     End Select
 
@@ -328,7 +327,7 @@ Partial Public Class SNMP_Info
                     wcd.Value = value
                     wcd.Raw = value_raw
 
-                    If CInt(obj.SmiSyntax) = 130 Then
+                    If obj.SmiSyntax = SmiSyntax.endOfMibView Then
                         Exit Do
                     End If
 

@@ -226,26 +226,26 @@ Partial Public Class SNMP_Info
                 ' as Nothing and DataType unset while Status is still True. Callers must check
                 ' Value, not only Status.
                 Select Case s.SmiSyntax
-                    Case Snmp_pp.SmiSyntax.COUNTER32
-                        mySNMPValue.DataType = SmiSyntax.COUNTER32.ToString
+                    Case Snmp_pp.SmiSyntax.Counter32
+                        mySNMPValue.DataType = SmiSyntax.Counter32.ToString
                         Dim val As Snmp_pp.Counter32 = CType(s, Snmp_pp.Counter32)
                         flValue = CLng(flValue)
                         ' Counter32 and Gauge32 are unsigned 32-bit values. Widening them to Int64
                         ' keeps values above Int32.MaxValue, e.g. 4294967295, from turning
                         ' negative.
                         flValue = val.ValueAsInt64
-                    Case Snmp_pp.SmiSyntax.COUNTER64
-                        mySNMPValue.DataType = SmiSyntax.COUNTER64.ToString
+                    Case Snmp_pp.SmiSyntax.Counter64
+                        mySNMPValue.DataType = SmiSyntax.Counter64.ToString
                         Dim val As Snmp_pp.Counter64 = CType(s, Snmp_pp.Counter64)
                         flValue = CLng(flValue)
                         flValue = val.ValueAsInt64
-                    Case Snmp_pp.SmiSyntax.GAUGE32
-                        mySNMPValue.DataType = SmiSyntax.GAUGE32.ToString
+                    Case Snmp_pp.SmiSyntax.Gauge32
+                        mySNMPValue.DataType = SmiSyntax.Gauge32.ToString
                         Dim val As Snmp_pp.Gauge32 = CType(s, Snmp_pp.Gauge32)
                         flValue = CLng(flValue)
                         flValue = val.ValueAsInt64
-                    Case Snmp_pp.SmiSyntax.INTEGER
-                        mySNMPValue.DataType = SmiSyntax.INTEGER.ToString
+                    Case Snmp_pp.SmiSyntax.Integer
+                        mySNMPValue.DataType = SmiSyntax.Integer.ToString
                         Dim val As Snmp_pp.SnmpInt32 = CType(s, Snmp_pp.SnmpInt32)
                         flValue = CInt(flValue)
                         ' SNMP INTEGER is signed 32-bit, so it is kept as Integer.
@@ -255,18 +255,18 @@ Partial Public Class SNMP_Info
                         Dim val As Snmp_pp.IpAddress = CType(s, Snmp_pp.IpAddress)
                         flValue = CStr(flValue)
                         flValue = val.ToString
-                    Case Snmp_pp.SmiSyntax.OCTET_STR
-                        mySNMPValue.DataType = SmiSyntax.OCTET_STR.ToString
+                    Case Snmp_pp.SmiSyntax.OctetString
+                        mySNMPValue.DataType = SmiSyntax.OctetString.ToString
                         Dim val As Snmp_pp.OctetStr = CType(s, Snmp_pp.OctetStr)
                         flValue = CStr(flValue)
                         flValue = val.ToString
-                    Case Snmp_pp.SmiSyntax.TIME_TICKS
-                        mySNMPValue.DataType = SmiSyntax.TIME_TICKS.ToString
+                    Case Snmp_pp.SmiSyntax.TimeTicks
+                        mySNMPValue.DataType = SmiSyntax.TimeTicks.ToString
                         Dim val As Snmp_pp.TimeTicks = CType(s, Snmp_pp.TimeTicks)
                         flValue = CLng(flValue)
                         flValue = val.ValueAsInt64
-                    Case CType(68, Snmp_pp.SmiSyntax)
-                    Case CType(69, Snmp_pp.SmiSyntax)
+                    Case Snmp_pp.SmiSyntax.Opaque
+                    Case Snmp_pp.SmiSyntax.NsapAddress
                 End Select
                 strSNMP_Oid = Nothing
                 vb = Nothing
@@ -330,23 +330,23 @@ Partial Public Class SNMP_Info
                 Dim flValue As Object = Nothing
                 Dim s As Snmp_pp.SnmpSyntax = resultVb.Value
                 Select Case s.SmiSyntax
-                    Case Snmp_pp.SmiSyntax.COUNTER32
-                        mySNMPValue.DataType = SmiSyntax.COUNTER32.ToString
+                    Case Snmp_pp.SmiSyntax.Counter32
+                        mySNMPValue.DataType = SmiSyntax.Counter32.ToString
                         Dim val As Snmp_pp.Counter32 = CType(s, Snmp_pp.Counter32)
                         flValue = CLng(flValue)
                         flValue = val.ValueAsInt64
-                    Case Snmp_pp.SmiSyntax.COUNTER64
-                        mySNMPValue.DataType = SmiSyntax.COUNTER64.ToString
+                    Case Snmp_pp.SmiSyntax.Counter64
+                        mySNMPValue.DataType = SmiSyntax.Counter64.ToString
                         Dim val As Snmp_pp.Counter64 = CType(s, Snmp_pp.Counter64)
                         flValue = CLng(flValue)
                         flValue = val.ValueAsInt64
-                    Case Snmp_pp.SmiSyntax.GAUGE32
-                        mySNMPValue.DataType = SmiSyntax.GAUGE32.ToString
+                    Case Snmp_pp.SmiSyntax.Gauge32
+                        mySNMPValue.DataType = SmiSyntax.Gauge32.ToString
                         Dim val As Snmp_pp.Gauge32 = CType(s, Snmp_pp.Gauge32)
                         flValue = CLng(flValue)
                         flValue = val.ValueAsInt64
-                    Case Snmp_pp.SmiSyntax.INTEGER
-                        mySNMPValue.DataType = SmiSyntax.INTEGER.ToString
+                    Case Snmp_pp.SmiSyntax.Integer
+                        mySNMPValue.DataType = SmiSyntax.Integer.ToString
                         Dim val As Snmp_pp.SnmpInt32 = CType(s, Snmp_pp.SnmpInt32)
                         flValue = CInt(flValue)
                         flValue = val.Value
@@ -355,18 +355,18 @@ Partial Public Class SNMP_Info
                         Dim val As Snmp_pp.IpAddress = CType(s, Snmp_pp.IpAddress)
                         flValue = CStr(flValue)
                         flValue = val.ToString
-                    Case Snmp_pp.SmiSyntax.OCTET_STR
-                        mySNMPValue.DataType = SmiSyntax.OCTET_STR.ToString
+                    Case Snmp_pp.SmiSyntax.OctetString
+                        mySNMPValue.DataType = SmiSyntax.OctetString.ToString
                         Dim val As Snmp_pp.OctetStr = CType(s, Snmp_pp.OctetStr)
                         flValue = CStr(flValue)
                         flValue = val.ToString
-                    Case Snmp_pp.SmiSyntax.TIME_TICKS
-                        mySNMPValue.DataType = SmiSyntax.TIME_TICKS.ToString
+                    Case Snmp_pp.SmiSyntax.TimeTicks
+                        mySNMPValue.DataType = SmiSyntax.TimeTicks.ToString
                         Dim val As Snmp_pp.TimeTicks = CType(s, Snmp_pp.TimeTicks)
                         flValue = CLng(flValue)
                         flValue = val.ValueAsInt64
-                    Case CType(68, Snmp_pp.SmiSyntax)
-                    Case CType(69, Snmp_pp.SmiSyntax)
+                    Case Snmp_pp.SmiSyntax.Opaque
+                    Case Snmp_pp.SmiSyntax.NsapAddress
                 End Select
                 strSNMP_Oid = Nothing
                 vb = Nothing

@@ -67,10 +67,10 @@ Partial Public Class SNMP_Info
 								Dim typ As SnmpSyntax = resultPair.Value
 								Dim val As Object = Nothing
 								Select Case typ.SmiSyntax
-									Case SmiSyntax.SMI_STRING
+									Case SmiSyntax.OctetString
 										Dim oct As OctetStr = typ
 
-									Case SmiSyntax.SMI_COUNTER32
+									Case SmiSyntax.Counter32
 										Try
 											Dim x As Counter32 = typ
 											val = CType(val, Long)
@@ -78,7 +78,7 @@ Partial Public Class SNMP_Info
 										Catch ex As Exception
 
 										End Try
-									Case SmiSyntax.SMI_COUNTER64
+									Case SmiSyntax.Counter64
 										Try
 											Dim x As Counter64 = typ
 											val = CType(val, Long)
@@ -86,7 +86,7 @@ Partial Public Class SNMP_Info
 										Catch ex As Exception
 
 										End Try
-									Case SmiSyntax.SMI_GAUGE32
+									Case SmiSyntax.Gauge32
 										Try
 											Dim x As Gauge32 = typ
 											val = CType(val, Long)
@@ -94,7 +94,7 @@ Partial Public Class SNMP_Info
 										Catch ex As Exception
 
 										End Try
-									Case SmiSyntax.SMI_INT32
+									Case SmiSyntax.Integer
 										Try
 
 											Dim x As SnmpInt32 = typ
@@ -104,7 +104,7 @@ Partial Public Class SNMP_Info
 
 										End Try
 
-									Case SmiSyntax.SMI_IPADDRESS
+									Case SmiSyntax.IpAddress
 										Try
 											Dim x As IpAddress = typ
 											val = CType(val, String)
@@ -113,7 +113,7 @@ Partial Public Class SNMP_Info
 
 										End Try
 
-									Case SmiSyntax.SMI_OCTET_STRING, SmiSyntax.SMI_UINT32
+									Case SmiSyntax.OctetString, SmiSyntax.UInteger32
 										Try
 											Dim oct As OctetStr = typ
 											Dim s As String = resultPair.Oid.ToString()
@@ -156,7 +156,7 @@ Partial Public Class SNMP_Info
 										Catch ex As Exception
 
 										End Try
-									Case SmiSyntax.SMI_TIMETICKS
+									Case SmiSyntax.TimeTicks
 										Try
 											Dim x As TimeTicks = typ
 											val = CType(val, Long)
@@ -164,7 +164,7 @@ Partial Public Class SNMP_Info
 										Catch ex As Exception
 
 										End Try
-									Case SmiSyntax.SMI_OID
+									Case SmiSyntax.ObjectIdentifier
 										Try
 											Dim x As Oid = typ
 
@@ -174,8 +174,8 @@ Partial Public Class SNMP_Info
 
 										End Try
 									Case SmiSyntax.SMI_BINARY
-									Case SmiSyntax.SMI_OPAQUE
-									Case SmiSyntax.SMI_NULL
+									Case SmiSyntax.Opaque
+									Case SmiSyntax.Null
 									Case SmiSyntax.SMI_VOID
 								End Select
 								' Every stored value ends up as text or Nothing. Types with no
@@ -194,7 +194,7 @@ Partial Public Class SNMP_Info
 
 								' The end-of-view entry is added to the results before the loop
 								' stops.
-								If typ.SmiSyntax = SmiSyntax.SMI_END_OF_MIB_VIEW Then
+								If typ.SmiSyntax = SmiSyntax.endOfMibView Then
 									Exit Do
 								End If
 							End If
@@ -282,10 +282,10 @@ Partial Public Class SNMP_Info
 								Dim typ As SnmpSyntax = resultPair.Value
 								Dim val As Object = Nothing
 								Select Case typ.SmiSyntax
-									Case SmiSyntax.SMI_STRING
+									Case SmiSyntax.OctetString
 										Dim oct As OctetStr = typ
 
-									Case SmiSyntax.SMI_COUNTER32
+									Case SmiSyntax.Counter32
 										Try
 											Dim x As Counter32 = typ
 											val = CType(val, Long)
@@ -293,7 +293,7 @@ Partial Public Class SNMP_Info
 										Catch ex As Exception
 
 										End Try
-									Case SmiSyntax.SMI_COUNTER64
+									Case SmiSyntax.Counter64
 										Try
 											Dim x As Counter64 = typ
 											val = CType(val, Long)
@@ -301,7 +301,7 @@ Partial Public Class SNMP_Info
 										Catch ex As Exception
 
 										End Try
-									Case SmiSyntax.SMI_GAUGE32
+									Case SmiSyntax.Gauge32
 										Try
 											Dim x As Gauge32 = typ
 											val = CType(val, Long)
@@ -309,7 +309,7 @@ Partial Public Class SNMP_Info
 										Catch ex As Exception
 
 										End Try
-									Case SmiSyntax.SMI_INT32
+									Case SmiSyntax.Integer
 										Try
 
 											Dim x As SnmpInt32 = typ
@@ -319,7 +319,7 @@ Partial Public Class SNMP_Info
 
 										End Try
 
-									Case SmiSyntax.SMI_IPADDRESS
+									Case SmiSyntax.IpAddress
 										Try
 											Dim x As IpAddress = typ
 											val = CType(val, String)
@@ -328,7 +328,7 @@ Partial Public Class SNMP_Info
 
 										End Try
 
-									Case SmiSyntax.SMI_OCTET_STRING, SmiSyntax.SMI_UINT32
+									Case SmiSyntax.OctetString, SmiSyntax.UInteger32
 										Try
 											Dim oct As OctetStr = typ
 											Dim s As String = resultPair.Oid.ToString()
@@ -364,7 +364,7 @@ Partial Public Class SNMP_Info
 										Catch ex As Exception
 
 										End Try
-									Case SmiSyntax.SMI_TIMETICKS
+									Case SmiSyntax.TimeTicks
 										Try
 											Dim x As TimeTicks = typ
 											val = CType(val, Long)
@@ -372,7 +372,7 @@ Partial Public Class SNMP_Info
 										Catch ex As Exception
 
 										End Try
-									Case SmiSyntax.SMI_OID
+									Case SmiSyntax.ObjectIdentifier
 										Try
 											Dim x As Oid = typ
 
@@ -382,8 +382,8 @@ Partial Public Class SNMP_Info
 
 										End Try
 									Case SmiSyntax.SMI_BINARY
-									Case SmiSyntax.SMI_OPAQUE
-									Case SmiSyntax.SMI_NULL
+									Case SmiSyntax.Opaque
+									Case SmiSyntax.Null
 									Case SmiSyntax.SMI_VOID
 								End Select
 								val = CType(val, String)
@@ -399,7 +399,7 @@ Partial Public Class SNMP_Info
 								newWalkData.Value = val
 								CompleteTable.Add(newWalkData)
 
-								If typ.SmiSyntax = SmiSyntax.SMI_END_OF_MIB_VIEW Then
+								If typ.SmiSyntax = SmiSyntax.endOfMibView Then
 									Exit Do
 								End If
 							End If

@@ -19,9 +19,9 @@ Partial Public Class SNMP_Info
                 Dim statusoid As Org.Snmp.Snmp_pp.Oid = New Org.Snmp.Snmp_pp.Oid("1.3.6.1.2.1.1.1.0")
 
                 Dim address = New Org.Snmp.Snmp_pp.UdpAddress(ipaddress)
-                Dim version1 = Org.Snmp.Snmp_pp.SnmpVersion.V3
+                Dim version1 = Org.Snmp.Snmp_pp.SnmpVersion.Ver3
                 Dim target = New Org.Snmp.Snmp_pp.UTarget(address, SNMP_V3User, Org.Snmp.Snmp_pp.SecurityModel.USM)
-                Dim requestpdu As Org.Snmp.Snmp_pp.Pdu = New Org.Snmp.Snmp_pp.Pdu(Org.Snmp.Snmp_pp.PduType.GET, statusoid)
+                Dim requestpdu As Org.Snmp.Snmp_pp.Pdu = New Org.Snmp.Snmp_pp.Pdu(Org.Snmp.Snmp_pp.PduType.Get, statusoid)
                 requestpdu.SecurityLevel = Org.Snmp.Snmp_pp.SecurityLevel.AUTH_PRIV
                 Dim responsepdu As Org.Snmp.Snmp_pp.Pdu = s.Invoke(requestpdu, target)
 

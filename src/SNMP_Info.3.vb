@@ -52,11 +52,11 @@ Partial Public Class SNMP_Info
                 'Check Version
                 Select Case Version
                     Case 1
-                        v1 = Snmp_pp.SnmpVersion.One
+                        v1 = Snmp_pp.SnmpVersion.Ver1
                     Case 2
-                        v1 = Snmp_pp.SnmpVersion.Two
+                        v1 = Snmp_pp.SnmpVersion.Ver2
                     Case Else
-                        v1 = Snmp_pp.SnmpVersion.One
+                        v1 = Snmp_pp.SnmpVersion.Ver1
                 End Select 'version
 
                 'Set Target
@@ -99,27 +99,27 @@ Partial Public Class SNMP_Info
                                 Dim v_v As Snmp_pp.Vb = SnmpResult.Vbs(0)
                                 Dim d_d As Snmp_pp.SnmpSyntax = v_v.Value
                                 Select Case d_d.SmiSyntax
-                                    Case Smi.SMI_ENUMS.SMI_COUNTER
+                                    Case Snmp_pp.SmiSyntax.Counter32
                                         Dim i32 As Snmp_pp.Counter32 = d_d
                                         vv = CType((CType(vv, Long)), Int64)
                                         vv = i32.ValueAsInt64
-                                    Case Smi.SMI_ENUMS.SMI_COUNTER64
+                                    Case Snmp_pp.SmiSyntax.Counter64
                                         Dim i64 As Snmp_pp.Counter64 = d_d
                                         vv = CType((CType(vv, Long)), Int64)
                                         vv = i64.ValueAsInt64
-                                    Case Smi.SMI_ENUMS.SMI_GAUGE
+                                    Case Snmp_pp.SmiSyntax.Gauge32
                                         Dim i32 As Snmp_pp.Gauge32 = d_d
                                         vv = CType((CType(vv, Long)), Int64)
                                         vv = i32.ValueAsInt64
-                                    Case Smi.SMI_ENUMS.SMI_INT
+                                    Case Snmp_pp.SmiSyntax.Integer
                                         Dim i32 As Snmp_pp.SnmpInt32 = d_d
                                         vv = CType((CType(vv, Integer)), Integer)
                                         vv = i32.Value
-                                    Case Smi.SMI_ENUMS.SMI_IPADDRESS
+                                    Case Snmp_pp.SmiSyntax.IpAddress
                                         Dim ip As Snmp_pp.IpAddress = d_d
                                         vv = CType((CType(vv, String)), String)
                                         vv = ip.ToString
-                                    Case Smi.SMI_ENUMS.SMI_STRING
+                                    Case Snmp_pp.SmiSyntax.OctetString
                                         Dim s As Snmp_pp.OctetStr = d_d
                                         vv = CType((CType(vv, String)), String)
                                         ' ifPhysAddress is formatted as two uppercase hex digits
@@ -145,14 +145,14 @@ Partial Public Class SNMP_Info
                                             vv = s.ToString
                                         End If
 
-                                    Case Smi.SMI_ENUMS.SMI_TIMETICKS
+                                    Case Snmp_pp.SmiSyntax.TimeTicks
                                         Dim ticks As Snmp_pp.TimeTicks = d_d
                                         vv = CType((CType(vv, Long)), Int64)
                                         vv = ticks.ValueAsInt64
                                     ' OPAQUE, NSAP and any other syntax leave vv as Nothing and
                                     ' are handled like a failed Get below.
-                                    Case Smi.SMI_ENUMS.SMI_OPAQUE
-                                    Case Smi.SMI_ENUMS.SMI_NSAP
+                                    Case Snmp_pp.SmiSyntax.Opaque
+                                    Case Snmp_pp.SmiSyntax.NsapAddress
                                     Case Else
 
                                 End Select

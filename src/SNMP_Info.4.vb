@@ -170,32 +170,32 @@ Partial Public Class SNMP_Info
                         Dim nextVb2 As Vb = CType(result2.Vbs(0), Vb)
                         Dim value2 As SnmpSyntax = CType(nextVb2.Value, SnmpSyntax)
                         Select Case value2.SmiSyntax
-                            Case SmiSyntax.COUNTER32
+                            Case SmiSyntax.Counter32
                                 Dim CiscoNodevalue As Snmp_pp.Counter32
                                 CiscoNodevalue = CType(value2, Counter32)
                                 Nodevalue = CType(Nodevalue, Long)
                                 Nodevalue = CType(CiscoNodevalue, Snmp_pp.Counter32).ValueAsInt64
-                            Case SmiSyntax.COUNTER64
+                            Case SmiSyntax.Counter64
                                 Dim CiscoNodevalue As Snmp_pp.Counter64
                                 CiscoNodevalue = CType(value2, Counter64)
                                 Nodevalue = CType(Nodevalue, Long)
                                 Nodevalue = CType(CiscoNodevalue, Snmp_pp.Counter64).ValueAsInt64
-                            Case SmiSyntax.GAUGE32
+                            Case SmiSyntax.Gauge32
                                 Dim CiscoNodevalue As Snmp_pp.Gauge32
                                 CiscoNodevalue = CType(value2, Gauge32)
                                 Nodevalue = CType(Nodevalue, Long)
                                 Nodevalue = CType(CiscoNodevalue, Snmp_pp.Gauge32).ValueAsInt64
-                            Case SmiSyntax.INTEGER32
+                            Case SmiSyntax.Integer
                                 Dim CiscoNodevalue As Snmp_pp.SnmpInt32
                                 CiscoNodevalue = CType(value2, SnmpInt32)
                                 Nodevalue = CType(Nodevalue, Integer)
                                 Nodevalue = CType(CiscoNodevalue, Snmp_pp.SnmpInt32).Value
-                            Case SmiSyntax.IP_ADDRESS
+                            Case SmiSyntax.IpAddress
                                 Dim CiscoNodevalue As Snmp_pp.IpAddress
                                 CiscoNodevalue = CType(value2, IpAddress)
                                 Nodevalue = CType(Nodevalue, String)
                                 Nodevalue = CType(CiscoNodevalue, Snmp_pp.IpAddress).ToString
-                            Case SmiSyntax.OCTET_STRING
+                            Case SmiSyntax.OctetString
                                 Dim CiscoNodevalue As Snmp_pp.OctetStr
                                 CiscoNodevalue = CType(value2, OctetStr)
                                 Nodevalue = CType(Nodevalue, String)
@@ -222,16 +222,16 @@ Partial Public Class SNMP_Info
                                     Nodevalue = CType(CiscoNodevalue, Snmp_pp.OctetStr).ToString
 
                                 End If
-                            Case SmiSyntax.TIME_TICKS
+                            Case SmiSyntax.TimeTicks
                                 Dim CiscoNodevalue As Snmp_pp.TimeTicks
                                 CiscoNodevalue = CType(value2, TimeTicks)
                                 Nodevalue = CType(Nodevalue, Long)
                                 ' Last change is kept as the raw TimeTicks count, in hundredths of
                                 ' a second, and later stored as its decimal text.
                                 Nodevalue = CType(CiscoNodevalue, Snmp_pp.TimeTicks).ValueAsInt64
-                            Case SmiSyntax.OPAQUE
+                            Case SmiSyntax.Opaque
 
-                            Case SmiSyntax.NSAP_ADDRESS
+                            Case SmiSyntax.NsapAddress
 
 
                         End Select

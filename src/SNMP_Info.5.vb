@@ -111,33 +111,33 @@ Partial Public Class SNMP_Info
 
                                 snFsyntax = snFvb.Value
                                 Select Case snFsyntax.SmiSyntax
-                                    Case SmiSyntax.SMI_COUNTER32
+                                    Case SmiSyntax.Counter32
                                         Dim c32 As Counter32 = snFsyntax
                                         lngValue = CLng(lngValue)
                                         lngValue = c32.ValueAsInt64
 
-                                    Case SmiSyntax.SMI_COUNTER64
+                                    Case SmiSyntax.Counter64
                                         Dim c64 As Counter64 = snFsyntax
                                         lngValue = CLng(lngValue)
                                         lngValue = c64.ValueAsInt64
 
-                                    Case SmiSyntax.SMI_GAUGE32
+                                    Case SmiSyntax.Gauge32
                                         Dim g32 As Gauge32 = snFsyntax
                                         lngValue = CLng(lngValue)
                                         lngValue = g32.ValueAsInt64
 
-                                    Case SmiSyntax.SMI_INTEGER
+                                    Case SmiSyntax.Integer
                                         Dim i32 As SnmpInt32 = snFsyntax
                                         lngValue = CInt(lngValue)
                                         lngValue = i32.Value
 
 
-                                    Case SmiSyntax.SMI_IPADDRESS
+                                    Case SmiSyntax.IpAddress
                                         Dim intIP As IpAddress = snFsyntax
                                         lngValue = CStr(lngValue)
                                         lngValue = CStr(intIP.ToString)
 
-                                    Case SmiSyntax.SMI_STRING
+                                    Case SmiSyntax.OctetString
 
                                         Dim s As OctetStr = snFsyntax
                                         lngValue = CStr(lngValue)
@@ -163,13 +163,13 @@ Partial Public Class SNMP_Info
                                         Else
                                             lngValue = s.ToString
                                         End If
-                                    Case SmiSyntax.SMI_TIMETICKS
+                                    Case SmiSyntax.TimeTicks
                                         Dim Gug As TimeTicks = snFsyntax
                                         lngValue = CLng(lngValue)
                                         lngValue = Gug.ValueAsInt64
-                                    Case SmiSyntax.SMI_END_OF_MIB_VIEW
+                                    Case SmiSyntax.endOfMibView
                                         ' do nothing
-                                    Case SmiSyntax.SMI_NO_SUCH_INSTANCE
+                                    Case SmiSyntax.noSuchInstance
                                         ' do nothing
                                 End Select
 

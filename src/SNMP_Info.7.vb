@@ -55,7 +55,7 @@ Partial Public Class SNMP_Info
                     Case 1
                         _SnmpVersion = Snmp_pp.SnmpVersion.Ver1
                     Case 2
-                        _SnmpVersion = Snmp_pp.SnmpVersion.Ver2C
+                        _SnmpVersion = Snmp_pp.SnmpVersion.Ver2
                 End Select
                 Dim ctarget As New CTarget(add, _SnmpVersion, readcommunity, writeCommunity)
                 AddressArray = New ArrayList
@@ -82,38 +82,35 @@ Partial Public Class SNMP_Info
                         ' Each request carries a single OID, so only the first varbind is read.
                         Dim Varbindtest As Snmp_pp.Vb = ReceivePDU.Vbs(0)
                         Dim Valuetest As Snmp_pp.SnmpSyntax = Varbindtest.Value
-                        ' The numeric codes match the SMI tags handled in each branch: 2 Integer,
-                        ' 4 OctetString, 64 IpAddress, 65 Counter32, 66 Gauge32, 67 TimeTicks, 70
-                        ' Counter64. Codes 68 and 69, and any code not listed, leave VarValue as
-                        ' Nothing.
+                        ' Opaque, NsapAddress and any syntax not listed leave VarValue as Nothing.
                         Select Case Valuetest.SmiSyntax
-                            Case 65
+                            Case Snmp_pp.SmiSyntax.Counter32
                                 Dim newsbytes As Snmp_pp.Counter32 = Valuetest
                                 VarValue = CLng(VarValue)
                                 ' ValueAsInt64 keeps unsigned 32-bit counters positive. A
                                 ' Counter32 at 4294967295 would not fit in an Integer but fits in
                                 ' a Long.
                                 VarValue = CType(newsbytes, Snmp_pp.SnmpUInt32).ValueAsInt64
-                            Case 70
+                            Case Snmp_pp.SmiSyntax.Counter64
                                 Dim newsbytes As Snmp_pp.Counter64 = Valuetest
                                 VarValue = CLng(VarValue)
                                 VarValue = CType(newsbytes, Snmp_pp.Counter64).ValueAsInt64
-                            Case 66
+                            Case Snmp_pp.SmiSyntax.Gauge32
                                 Dim newsbytes As Snmp_pp.Gauge32 = Valuetest
                                 VarValue = CLng(VarValue)
                                 VarValue = CType(newsbytes, Snmp_pp.SnmpUInt32).ValueAsInt64
 
-                            Case 2
+                            Case Snmp_pp.SmiSyntax.Integer
                                 Dim newsbytes As Snmp_pp.SnmpInt32 = Valuetest
                                 VarValue = CInt(VarValue)
                                 VarValue = CType(newsbytes, Snmp_pp.SnmpInt32).Value
 
-                            Case 64
+                            Case Snmp_pp.SmiSyntax.IpAddress
                                 Dim newsbytes As Snmp_pp.IpAddress = Valuetest
                                 VarValue = CStr(VarValue)
                                 VarValue = CType(newsbytes, Snmp_pp.Address).ToString
 
-                            Case 4
+                            Case Snmp_pp.SmiSyntax.OctetString
                                 Dim newsbytes As Snmp_pp.OctetStr = Valuetest
                                 VarValue = CStr(VarValue)
                                 If OidArray(pos) = "1.3.6.1.2.1.2.2.1.6" Then
@@ -134,20 +131,20 @@ Partial Public Class SNMP_Info
                                 Else
                                     VarValue = newsbytes.ToString
                                 End If
-                            Case 67
+                            Case Snmp_pp.SmiSyntax.TimeTicks
                                 Dim newsbytes As Snmp_pp.TimeTicks = Valuetest
                                 VarValue = CLng(VarValue)
                                 VarValue = CType(newsbytes, Snmp_pp.SnmpUInt32).ValueAsInt64
-                            Case 68
+                            Case Snmp_pp.SmiSyntax.Opaque
 
-                            Case 69
+                            Case Snmp_pp.SmiSyntax.NsapAddress
 
                         End Select
 
                     Catch ex As Snmp_pp.SnmpClassException
-                        ' Status -5 is reported as a timeout. Every other status passes the
-                        ' library's own message through.
-                        If ex.Status = -5 Then
+                        ' A timeout is reported as such. Every other status passes the library's
+                        ' own message through.
+                        If ex.Status = Snmp_pp.Snmp_ppStatus.SNMP_CLASS_TIMEOUT Then
                             RaiseEvent ReturnError("Error in getSNMP_IfInterfaceCounter -" & ipaddress, "Timeout - Check the configuration for the device, the community name is wrong or the server is not allowed to query the device " & ex.Message)
                             RaiseEvent ReturnError("Error in getSNMP_IfInterfaceCounter -" & ipaddress, "OID = " & oidstr)
                             ' ErrorMessage is overwritten by each failing OID, so the event

@@ -98,7 +98,7 @@ Partial Public Class SNMP_Info
                                 WertALL = CLng(WertALL)
                                 WertALL = (DirectCast(number, SnmpUInt32)).ValueAsInt64
 
-                            Case SmiSyntax.Integer32
+                            Case SmiSyntax.Integer
                                 Dim number As SnmpInt32 = SnmpData
                                 WertALL = CInt(WertALL)
                                 WertALL = number.Value
@@ -137,13 +137,13 @@ Partial Public Class SNMP_Info
                                 'used to provide the capability to pass arbitrary ASN.1 syntax.
                                 'The encoded value is an octet string.
 
-                            Case SmiSyntax.Nsap
+                            Case SmiSyntax.NsapAddress
 
                         End Select
                     Catch exx As SnmpClassException
-                        ' Status -5 is reported with the community and access hint. Every other
+                        ' A timeout is reported with the community and access hint. Every other
                         ' status is reported with the library message only.
-                        If exx.Status = -5 Then
+                        If exx.Status = Snmp_ppStatus.SNMP_CLASS_TIMEOUT Then
                             RaiseEvent ReturnError("Error in getSNMP_IfInterfaceHighPerfCounter -" & ipaddress, "Check the configuration for the device, the community name is wrong or the server is not allowed to query the device " & exx.Message)
                             RaiseEvent ReturnError("Error in getSNMP_IfInterfaceHighPerfCounter -" & ipaddress, "OID = " & sy)
 

@@ -189,7 +189,7 @@ Partial Public Class SNMP_Info
 
                 Dim target As Snmp_pp.Address = New Snmp_pp.UdpAddress(ipaddress)
                 ' This method always uses SNMPv1, unlike the methods that take a version argument.
-                Dim version As Snmp_pp.SnmpVersion = Snmp_pp.SnmpVersion.VER1
+                Dim version As Snmp_pp.SnmpVersion = Snmp_pp.SnmpVersion.Ver1
                 Dim comTarget As Snmp_pp.SnmpTarget = New Snmp_pp.CTarget(target, version, readcommunity, writecommunity)
 
                 ' If this ifNumber GET fails, the walk never runs.
@@ -197,7 +197,7 @@ Partial Public Class SNMP_Info
 
                 ' Get count of Ifinterfaces
                 Dim vb As New Snmp_pp.Vb(oid)
-                Dim pdu As New Snmp_pp.Pdu(Snmp_pp.PduType.SNMP_PDU_GET, oid)
+                Dim pdu As New Snmp_pp.Pdu(Snmp_pp.PduType.Get, oid)
                 Dim result As Snmp_pp.Pdu = SnmpToolkit.Invoke(pdu, comTarget)
                 Dim vbstc As Snmp_pp.Vb = result.Vbs(0)
                 Dim valuesnmpstr = vbstc.Value
@@ -206,7 +206,7 @@ Partial Public Class SNMP_Info
                 ' Here a walk because there are maybe gaps in the interface table
                 oid = New Snmp_pp.Oid("1.3.6.1.2.1.2.2.1.1")
                 vb = New Snmp_pp.Vb(oid)
-                pdu = New Snmp_pp.Pdu(Snmp_pp.PduType.SNMP_PDU_GETNEXT, oid)
+                pdu = New Snmp_pp.Pdu(Snmp_pp.PduType.GetNext, oid)
 
                 Do
                     result = SnmpToolkit.Invoke(pdu, comTarget)
@@ -292,11 +292,11 @@ Partial Public Class SNMP_Info
                 Dim target As Snmp_pp.Address = New Snmp_pp.UdpAddress(ipaddress)
                 ' Any version other than 1, 2 or 3 leaves SNMPVersion at the enum's default value.
                 If version = 1 Then
-                    SNMPVersion = Snmp_pp.SnmpVersion.VER1
+                    SNMPVersion = Snmp_pp.SnmpVersion.Ver1
                 ElseIf version = 2 Then
-                    SNMPVersion = Snmp_pp.SnmpVersion.VER2
+                    SNMPVersion = Snmp_pp.SnmpVersion.Ver2
                 ElseIf version = 3 Then
-                    SNMPVersion = Snmp_pp.SnmpVersion.VER3
+                    SNMPVersion = Snmp_pp.SnmpVersion.Ver3
                 End If
 
                 Dim comTarget As Snmp_pp.SnmpTarget = New Snmp_pp.CTarget(target, SNMPVersion, readcommunity, writecommunity)
@@ -305,7 +305,7 @@ Partial Public Class SNMP_Info
 
                 ' Get count of Ifinterfaces
                 Dim vb As Snmp_pp.Vb = New Snmp_pp.Vb(oid)
-                Dim pdu As Snmp_pp.Pdu = New Snmp_pp.Pdu(Snmp_pp.PduType.SNMP_PDU_GET, oid)
+                Dim pdu As Snmp_pp.Pdu = New Snmp_pp.Pdu(Snmp_pp.PduType.Get, oid)
                 Dim result As Snmp_pp.Pdu = SnmpToolkit.Invoke(pdu, comTarget)
                 Dim vbstc As Snmp_pp.Vb = result.Vbs(0)
                 Dim valuesnmpstr = vbstc.Value
@@ -318,7 +318,7 @@ Partial Public Class SNMP_Info
                 ' Here a walk because there are maybe gaps in the interface table
                 oid = New Snmp_pp.Oid("1.3.6.1.2.1.2.2.1.1")
                 vb = New Snmp_pp.Vb(oid)
-                pdu = New Snmp_pp.Pdu(Snmp_pp.PduType.SNMP_PDU_GETNEXT, oid)
+                pdu = New Snmp_pp.Pdu(Snmp_pp.PduType.GetNext, oid)
 
                 Do
                     result = SnmpToolkit.Invoke(pdu, comTarget)
@@ -408,9 +408,9 @@ Partial Public Class SNMP_Info
                 ' Only versions 1 and 2 are mapped; any other value leaves SNMPVersion at the
                 ' enum's default.
                 If version = 1 Then
-                    SNMPVersion = Snmp_pp.SnmpVersion.VER1
+                    SNMPVersion = Snmp_pp.SnmpVersion.Ver1
                 ElseIf version = 2 Then
-                    SNMPVersion = Snmp_pp.SnmpVersion.VER2
+                    SNMPVersion = Snmp_pp.SnmpVersion.Ver2
                 End If
 
                 ' The read community is also passed as the write community, since this method only
@@ -418,7 +418,7 @@ Partial Public Class SNMP_Info
                 Dim comTarget As Snmp_pp.SnmpTarget = New Snmp_pp.CTarget(target, SNMPVersion, readcommunity, readcommunity)
                 Dim oid As Snmp_pp.Oid = New Snmp_pp.Oid("1.3.6.1.4.1.9.9.42.1.2.1.1") 'rttMonCtrlAdminIndex
                 Dim vb As Snmp_pp.Vb = New Snmp_pp.Vb(oid)
-                Dim pdu As Snmp_pp.Pdu = New Snmp_pp.Pdu(Snmp_pp.PduType.SNMP_PDU_GETNEXT, oid)
+                Dim pdu As Snmp_pp.Pdu = New Snmp_pp.Pdu(Snmp_pp.PduType.GetNext, oid)
                 Dim result As Snmp_pp.Pdu
                 Dim vbstc As Snmp_pp.Vb
                 Dim valsnmp As Snmp_pp.SnmpSyntax

@@ -81,7 +81,7 @@ Partial Public Class SNMP_Info
                 Dim vb As Vb = New Vb(oid)
                 ' GetNext from ifNumber.0 returns the object after it, normally the first ifIndex
                 ' of the table. A positive value there means at least one row exists.
-                Dim request As Pdu = New Pdu(PduType.Getnext, oid)
+                Dim request As Pdu = New Pdu(PduType.GetNext, oid)
                 Dim response As Pdu = Nothing
                 Dim vbx As Vb
                 Dim sx As SnmpSyntax
@@ -132,32 +132,32 @@ Partial Public Class SNMP_Info
                                 ' value up to 4294967295 keeps its full range. Opaque and any
                                 ' other syntax leave value Nothing.
                                 Select Case sx.SmiSyntax
-                                    Case SmiSyntax.ASN_APP_COUNTER
+                                    Case SmiSyntax.Counter32
                                         Dim sxx As Counter32 = sx
                                         value = CLng(value)
                                         value = sxx.ValueAsInt64
 
-                                    Case SmiSyntax.ASN_APP_COUNTER64
+                                    Case SmiSyntax.Counter64
                                         Dim sxx As Counter64 = sx
                                         value = CLng(value)
                                         value = sxx.ValueAsInt64
 
-                                    Case SmiSyntax.ASN_APP_GAUGE
+                                    Case SmiSyntax.Gauge32
                                         Dim sxx As Gauge32 = sx
                                         value = CLng(value)
                                         value = sxx.ValueAsInt64
 
-                                    Case SmiSyntax.ASN_INTEGER
+                                    Case SmiSyntax.Integer
                                         Dim sxx As SnmpInt32 = sx
                                         value = CInt(value)
                                         value = sxx.Value
 
-                                    Case SmiSyntax.ASN_APP_IPADDRESS
+                                    Case SmiSyntax.IpAddress
                                         Dim sxx As Org.Snmp.Snmp_pp.IpAddress = sx
                                         value = CStr(value)
                                         value = sxx.ToString()
 
-                                    Case SmiSyntax.ASN_OCTET_STR
+                                    Case SmiSyntax.OctetString
                                         Dim sxx As OctetStr = sx
                                         value = CStr(value)
 
@@ -187,9 +187,9 @@ Partial Public Class SNMP_Info
                                         End If
 
 
-                                    Case SmiSyntax.ASN_OPAQUE
+                                    Case SmiSyntax.Opaque
 
-                                    Case SmiSyntax.ASN_TIMETICKS
+                                    Case SmiSyntax.TimeTicks
                                         Dim sxx As TimeTicks = sx
                                         value = sxx.ValueAsInt64
 
