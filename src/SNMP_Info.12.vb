@@ -368,9 +368,9 @@ Partial Public Class SNMP_Info
                     ' Values keep request order: 0 is allocation units, 1 is size and 2 is used,
                     ' both counted in units. For example, units 4096 and used 250 give 1024000
                     ' bytes used.
-                    values.Add(CType(oids1(0).Value, SnmpSyntax).ToString())
-                    values.Add(CType(oids1(1).Value, SnmpSyntax).ToString())
-                    values.Add(CType(oids1(2).Value, SnmpSyntax).ToString())
+                    values.Add(oids1(0).Value.ToString())
+                    values.Add(oids1(1).Value.ToString())
+                    values.Add(oids1(2).Value.ToString())
                     ' OID holds the storage index here, not an OID string.
                     return_Data.OID = StorageIndex
                     return_Data.Value = values
@@ -450,9 +450,9 @@ Partial Public Class SNMP_Info
                     Dim oids1() As Vb
                     oids1 = Data.Value
                     ' Index 0, 1 and 2 match the column order above; callers rely on this order.
-                    values.Add(CType(oids1(0).Value, SnmpSyntax).ToString())
-                    values.Add(CType(oids1(1).Value, SnmpSyntax).ToString())
-                    values.Add(CType(oids1(2).Value, SnmpSyntax).ToString())
+                    values.Add(oids1(0).Value.ToString())
+                    values.Add(oids1(1).Value.ToString())
+                    values.Add(oids1(2).Value.ToString())
                     return_Data.OID = StorageIndex
                     return_Data.Value = values
                     return_Data.StatusText = "OK"

@@ -164,7 +164,7 @@ Partial Public Class SNMP_Info
                     Used = QNAP_StorageValue(vbs(1).Value.ToString)
 
                     arr1.Add(Total)
-                    Dim arrval As Long = CLng(Total) - CLng(Used)
+                    Dim arrval As Long = Total - Used
                     arr1.Add(arrval)
                     arr1.Add(Used)
                     result.OID = StorageIndexStr

@@ -152,7 +152,6 @@ Partial Public Class SNMP_Info
 
                         Try
                             Dim vCount32 As Org.Snmp.Snmp_pp.Counter32 = syntax
-                            objuint = CLng(objuint)
                             ' Read as Int64 so the full unsigned 32-bit range (up to 4294967295)
                             ' fits without going negative.
                             objuint = vCount32.ValueAsInt64
@@ -163,7 +162,6 @@ Partial Public Class SNMP_Info
                     Case Snmp_pp.SmiSyntax.Counter64 'UINT64 CounterSmi
                         Try
                             Dim vCount64 As Org.Snmp.Snmp_pp.Counter64 = syntax
-                            objuint = CLng(objuint)
                             objuint = vCount64.ValueAsInt64
                         Catch ex As Exception
 
@@ -171,7 +169,6 @@ Partial Public Class SNMP_Info
                     Case Snmp_pp.SmiSyntax.Gauge32
                         Try
                             Dim vTemp As Org.Snmp.Snmp_pp.Gauge32 = syntax
-                            objuint = CLng(objuint)
                             objuint = vTemp.ValueAsInt64
                         Catch ex As Exception
 
@@ -179,7 +176,6 @@ Partial Public Class SNMP_Info
                     Case Snmp_pp.SmiSyntax.Integer
                         Try
                             Dim vTemp As Org.Snmp.Snmp_pp.SnmpInt32 = syntax
-                            objuint = CLng(objuint)
                             objuint = vTemp.Value
                         Catch ex As Exception
 
@@ -187,7 +183,6 @@ Partial Public Class SNMP_Info
                     Case Snmp_pp.SmiSyntax.IpAddress
                         Try
                             Dim vTemp As Org.Snmp.Snmp_pp.IpAddress = syntax
-                            objuint = CStr(objuint)
                             objuint = vTemp.ToString()
                         Catch ex As Exception
 
@@ -206,7 +201,6 @@ Partial Public Class SNMP_Info
                     Case Snmp_pp.SmiSyntax.TimeTicks
                         Try
                             Dim vTemp As Org.Snmp.Snmp_pp.TimeTicks = syntax
-                            objuint = CLng(objuint)
                             objuint = vTemp.ValueAsInt64
                         Catch ex As Exception
 

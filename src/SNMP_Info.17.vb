@@ -304,11 +304,10 @@ Partial Public Class SNMP_Info
             ' TimeTicks count hundredths of a second, e.g. 360000 is one hour. Any other syntax
             ' leaves the result at 0, which is also what a failure returns.
             If (snmptag.SmiSyntax = SmiSyntax.TimeTicks) Then
-                Dim tmp As TimeTicks = DirectCast(snmptag, TimeTicks)
-                Dim v32 As SnmpUInt32 = DirectCast(tmp, SnmpUInt32)
+                Dim ticks As TimeTicks = DirectCast(snmptag, TimeTicks)
                 ' Read as Int64 because the unsigned 32-bit value can reach 4294967295, beyond the
                 ' Integer range.
-                val = v32.ValueAsInt64
+                val = ticks.ValueAsInt64
             End If
             snmpSession.Dispose()
 

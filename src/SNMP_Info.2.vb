@@ -229,7 +229,6 @@ Partial Public Class SNMP_Info
                     Case Snmp_pp.SmiSyntax.Counter32
                         mySNMPValue.DataType = SmiSyntax.Counter32.ToString
                         Dim val As Snmp_pp.Counter32 = CType(s, Snmp_pp.Counter32)
-                        flValue = CLng(flValue)
                         ' Counter32 and Gauge32 are unsigned 32-bit values. Widening them to Int64
                         ' keeps values above Int32.MaxValue, e.g. 4294967295, from turning
                         ' negative.
@@ -237,33 +236,27 @@ Partial Public Class SNMP_Info
                     Case Snmp_pp.SmiSyntax.Counter64
                         mySNMPValue.DataType = SmiSyntax.Counter64.ToString
                         Dim val As Snmp_pp.Counter64 = CType(s, Snmp_pp.Counter64)
-                        flValue = CLng(flValue)
                         flValue = val.ValueAsInt64
                     Case Snmp_pp.SmiSyntax.Gauge32
                         mySNMPValue.DataType = SmiSyntax.Gauge32.ToString
                         Dim val As Snmp_pp.Gauge32 = CType(s, Snmp_pp.Gauge32)
-                        flValue = CLng(flValue)
                         flValue = val.ValueAsInt64
                     Case Snmp_pp.SmiSyntax.Integer
                         mySNMPValue.DataType = SmiSyntax.Integer.ToString
                         Dim val As Snmp_pp.SnmpInt32 = CType(s, Snmp_pp.SnmpInt32)
-                        flValue = CInt(flValue)
                         ' SNMP INTEGER is signed 32-bit, so it is kept as Integer.
                         flValue = val.Value
                     Case Snmp_pp.SmiSyntax.IpAddress
                         mySNMPValue.DataType = SmiSyntax.IpAddress.ToString
                         Dim val As Snmp_pp.IpAddress = CType(s, Snmp_pp.IpAddress)
-                        flValue = CStr(flValue)
                         flValue = val.ToString
                     Case Snmp_pp.SmiSyntax.OctetString
                         mySNMPValue.DataType = SmiSyntax.OctetString.ToString
                         Dim val As Snmp_pp.OctetStr = CType(s, Snmp_pp.OctetStr)
-                        flValue = CStr(flValue)
                         flValue = val.ToString
                     Case Snmp_pp.SmiSyntax.TimeTicks
                         mySNMPValue.DataType = SmiSyntax.TimeTicks.ToString
                         Dim val As Snmp_pp.TimeTicks = CType(s, Snmp_pp.TimeTicks)
-                        flValue = CLng(flValue)
                         flValue = val.ValueAsInt64
                     Case Snmp_pp.SmiSyntax.Opaque
                     Case Snmp_pp.SmiSyntax.NsapAddress
@@ -333,37 +326,30 @@ Partial Public Class SNMP_Info
                     Case Snmp_pp.SmiSyntax.Counter32
                         mySNMPValue.DataType = SmiSyntax.Counter32.ToString
                         Dim val As Snmp_pp.Counter32 = CType(s, Snmp_pp.Counter32)
-                        flValue = CLng(flValue)
                         flValue = val.ValueAsInt64
                     Case Snmp_pp.SmiSyntax.Counter64
                         mySNMPValue.DataType = SmiSyntax.Counter64.ToString
                         Dim val As Snmp_pp.Counter64 = CType(s, Snmp_pp.Counter64)
-                        flValue = CLng(flValue)
                         flValue = val.ValueAsInt64
                     Case Snmp_pp.SmiSyntax.Gauge32
                         mySNMPValue.DataType = SmiSyntax.Gauge32.ToString
                         Dim val As Snmp_pp.Gauge32 = CType(s, Snmp_pp.Gauge32)
-                        flValue = CLng(flValue)
                         flValue = val.ValueAsInt64
                     Case Snmp_pp.SmiSyntax.Integer
                         mySNMPValue.DataType = SmiSyntax.Integer.ToString
                         Dim val As Snmp_pp.SnmpInt32 = CType(s, Snmp_pp.SnmpInt32)
-                        flValue = CInt(flValue)
                         flValue = val.Value
                     Case Snmp_pp.SmiSyntax.IpAddress
                         mySNMPValue.DataType = SmiSyntax.IpAddress.ToString
                         Dim val As Snmp_pp.IpAddress = CType(s, Snmp_pp.IpAddress)
-                        flValue = CStr(flValue)
                         flValue = val.ToString
                     Case Snmp_pp.SmiSyntax.OctetString
                         mySNMPValue.DataType = SmiSyntax.OctetString.ToString
                         Dim val As Snmp_pp.OctetStr = CType(s, Snmp_pp.OctetStr)
-                        flValue = CStr(flValue)
                         flValue = val.ToString
                     Case Snmp_pp.SmiSyntax.TimeTicks
                         mySNMPValue.DataType = SmiSyntax.TimeTicks.ToString
                         Dim val As Snmp_pp.TimeTicks = CType(s, Snmp_pp.TimeTicks)
-                        flValue = CLng(flValue)
                         flValue = val.ValueAsInt64
                     Case Snmp_pp.SmiSyntax.Opaque
                     Case Snmp_pp.SmiSyntax.NsapAddress

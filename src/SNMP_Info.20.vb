@@ -73,7 +73,6 @@ Partial Public Class SNMP_Info
 									Case SmiSyntax.Counter32
 										Try
 											Dim x As Counter32 = typ
-											val = CType(val, Long)
 											val = x.ValueAsInt64
 										Catch ex As Exception
 
@@ -81,7 +80,6 @@ Partial Public Class SNMP_Info
 									Case SmiSyntax.Counter64
 										Try
 											Dim x As Counter64 = typ
-											val = CType(val, Long)
 											val = x.ValueAsInt64
 										Catch ex As Exception
 
@@ -89,7 +87,6 @@ Partial Public Class SNMP_Info
 									Case SmiSyntax.Gauge32
 										Try
 											Dim x As Gauge32 = typ
-											val = CType(val, Long)
 											val = x.ValueAsInt64
 										Catch ex As Exception
 
@@ -98,7 +95,6 @@ Partial Public Class SNMP_Info
 										Try
 
 											Dim x As SnmpInt32 = typ
-											val = CType(val, Long)
 											val = x.Value
 										Catch ex As Exception
 
@@ -107,7 +103,6 @@ Partial Public Class SNMP_Info
 									Case SmiSyntax.IpAddress
 										Try
 											Dim x As IpAddress = typ
-											val = CType(val, String)
 											val = x.ToString
 										Catch ex As Exception
 
@@ -159,7 +154,6 @@ Partial Public Class SNMP_Info
 									Case SmiSyntax.TimeTicks
 										Try
 											Dim x As TimeTicks = typ
-											val = CType(val, Long)
 											val = x.ValueAsInt64
 										Catch ex As Exception
 
@@ -288,7 +282,6 @@ Partial Public Class SNMP_Info
 									Case SmiSyntax.Counter32
 										Try
 											Dim x As Counter32 = typ
-											val = CType(val, Long)
 											val = x.ValueAsInt64
 										Catch ex As Exception
 
@@ -296,7 +289,6 @@ Partial Public Class SNMP_Info
 									Case SmiSyntax.Counter64
 										Try
 											Dim x As Counter64 = typ
-											val = CType(val, Long)
 											val = x.ValueAsInt64
 										Catch ex As Exception
 
@@ -304,7 +296,6 @@ Partial Public Class SNMP_Info
 									Case SmiSyntax.Gauge32
 										Try
 											Dim x As Gauge32 = typ
-											val = CType(val, Long)
 											val = x.ValueAsInt64
 										Catch ex As Exception
 
@@ -313,7 +304,6 @@ Partial Public Class SNMP_Info
 										Try
 
 											Dim x As SnmpInt32 = typ
-											val = CType(val, Long)
 											val = x.Value
 										Catch ex As Exception
 
@@ -322,7 +312,6 @@ Partial Public Class SNMP_Info
 									Case SmiSyntax.IpAddress
 										Try
 											Dim x As IpAddress = typ
-											val = CType(val, String)
 											val = x.ToString
 										Catch ex As Exception
 
@@ -367,7 +356,6 @@ Partial Public Class SNMP_Info
 									Case SmiSyntax.TimeTicks
 										Try
 											Dim x As TimeTicks = typ
-											val = CType(val, Long)
 											val = x.ValueAsInt64
 										Catch ex As Exception
 

@@ -101,27 +101,21 @@ Partial Public Class SNMP_Info
                                 Select Case d_d.SmiSyntax
                                     Case Snmp_pp.SmiSyntax.Counter32
                                         Dim i32 As Snmp_pp.Counter32 = d_d
-                                        vv = CType((CType(vv, Long)), Int64)
                                         vv = i32.ValueAsInt64
                                     Case Snmp_pp.SmiSyntax.Counter64
                                         Dim i64 As Snmp_pp.Counter64 = d_d
-                                        vv = CType((CType(vv, Long)), Int64)
                                         vv = i64.ValueAsInt64
                                     Case Snmp_pp.SmiSyntax.Gauge32
                                         Dim i32 As Snmp_pp.Gauge32 = d_d
-                                        vv = CType((CType(vv, Long)), Int64)
                                         vv = i32.ValueAsInt64
                                     Case Snmp_pp.SmiSyntax.Integer
                                         Dim i32 As Snmp_pp.SnmpInt32 = d_d
-                                        vv = CType((CType(vv, Integer)), Integer)
                                         vv = i32.Value
                                     Case Snmp_pp.SmiSyntax.IpAddress
                                         Dim ip As Snmp_pp.IpAddress = d_d
-                                        vv = CType((CType(vv, String)), String)
                                         vv = ip.ToString
                                     Case Snmp_pp.SmiSyntax.OctetString
                                         Dim s As Snmp_pp.OctetStr = d_d
-                                        vv = CType((CType(vv, String)), String)
                                         ' ifPhysAddress is formatted as two uppercase hex digits
                                         ' per byte joined by colons, e.g. bytes 0, 26, 43 give
                                         ' "00:1A:2B". An empty address gives "".
@@ -147,7 +141,6 @@ Partial Public Class SNMP_Info
 
                                     Case Snmp_pp.SmiSyntax.TimeTicks
                                         Dim ticks As Snmp_pp.TimeTicks = d_d
-                                        vv = CType((CType(vv, Long)), Int64)
                                         vv = ticks.ValueAsInt64
                                     ' OPAQUE, NSAP and any other syntax leave vv as Nothing and
                                     ' are handled like a failed Get below.
@@ -414,7 +407,7 @@ Partial Public Class SNMP_Info
 
                 Dim intIndex As Integer = CType(arr(arr.Length - 1), Integer)
 
-                oVlanItf.IfIndex = CType(intIndex, Integer)
+                oVlanItf.IfIndex = intIndex
 
                 ' Only the Trunking and NotTrunking values are mapped. Any other value reported by
                 ' the device becomes Undefined.

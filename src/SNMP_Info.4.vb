@@ -149,8 +149,8 @@ Partial Public Class SNMP_Info
                 ' The ifNumber Get gates the whole query. If it failed, or its value is not an
                 ' SnmpInt32, the Catch below raises ReturnError with that error and returns
                 ' Nothing.
-                Dim nextVb As Vb = CType(result1.Vbs(0), Vb)
-                Dim value As SnmpSyntax = CType(nextVb.Value, SnmpSyntax)
+                Dim nextVb As Vb = result1.Vbs(0)
+                Dim value As SnmpSyntax = nextVb.Value
                 Dim numberOfInterfaces As SnmpInt32 = CType(value, SnmpInt32)
 
                 Dim FinalIfIndexDetail As New SNMP_IfIndexOperationalStatus
@@ -167,38 +167,32 @@ Partial Public Class SNMP_Info
                     ' Syntaxes with no branch below, such as OPAQUE, also leave it Nothing.
                     Try
                         result2 = agent.Invoke(pdu2, target)
-                        Dim nextVb2 As Vb = CType(result2.Vbs(0), Vb)
-                        Dim value2 As SnmpSyntax = CType(nextVb2.Value, SnmpSyntax)
+                        Dim nextVb2 As Vb = result2.Vbs(0)
+                        Dim value2 As SnmpSyntax = nextVb2.Value
                         Select Case value2.SmiSyntax
                             Case SmiSyntax.Counter32
                                 Dim CiscoNodevalue As Snmp_pp.Counter32
                                 CiscoNodevalue = CType(value2, Counter32)
-                                Nodevalue = CType(Nodevalue, Long)
-                                Nodevalue = CType(CiscoNodevalue, Snmp_pp.Counter32).ValueAsInt64
+                                Nodevalue = CiscoNodevalue.ValueAsInt64
                             Case SmiSyntax.Counter64
                                 Dim CiscoNodevalue As Snmp_pp.Counter64
                                 CiscoNodevalue = CType(value2, Counter64)
-                                Nodevalue = CType(Nodevalue, Long)
-                                Nodevalue = CType(CiscoNodevalue, Snmp_pp.Counter64).ValueAsInt64
+                                Nodevalue = CiscoNodevalue.ValueAsInt64
                             Case SmiSyntax.Gauge32
                                 Dim CiscoNodevalue As Snmp_pp.Gauge32
                                 CiscoNodevalue = CType(value2, Gauge32)
-                                Nodevalue = CType(Nodevalue, Long)
-                                Nodevalue = CType(CiscoNodevalue, Snmp_pp.Gauge32).ValueAsInt64
+                                Nodevalue = CiscoNodevalue.ValueAsInt64
                             Case SmiSyntax.Integer
                                 Dim CiscoNodevalue As Snmp_pp.SnmpInt32
                                 CiscoNodevalue = CType(value2, SnmpInt32)
-                                Nodevalue = CType(Nodevalue, Integer)
-                                Nodevalue = CType(CiscoNodevalue, Snmp_pp.SnmpInt32).Value
+                                Nodevalue = CiscoNodevalue.Value
                             Case SmiSyntax.IpAddress
                                 Dim CiscoNodevalue As Snmp_pp.IpAddress
                                 CiscoNodevalue = CType(value2, IpAddress)
-                                Nodevalue = CType(Nodevalue, String)
-                                Nodevalue = CType(CiscoNodevalue, Snmp_pp.IpAddress).ToString
+                                Nodevalue = CiscoNodevalue.ToString
                             Case SmiSyntax.OctetString
                                 Dim CiscoNodevalue As Snmp_pp.OctetStr
                                 CiscoNodevalue = CType(value2, OctetStr)
-                                Nodevalue = CType(Nodevalue, String)
 
                                 ' ifPhysAddress is formatted as two-digit uppercase hex bytes
                                 ' joined by colons, e.g. bytes 0, 26, 43 give "00:1A:2B". An empty
@@ -219,16 +213,15 @@ Partial Public Class SNMP_Info
                                         Nodevalue = ""
                                     End If
                                 Else
-                                    Nodevalue = CType(CiscoNodevalue, Snmp_pp.OctetStr).ToString
+                                    Nodevalue = CiscoNodevalue.ToString
 
                                 End If
                             Case SmiSyntax.TimeTicks
                                 Dim CiscoNodevalue As Snmp_pp.TimeTicks
                                 CiscoNodevalue = CType(value2, TimeTicks)
-                                Nodevalue = CType(Nodevalue, Long)
                                 ' Last change is kept as the raw TimeTicks count, in hundredths of
                                 ' a second, and later stored as its decimal text.
-                                Nodevalue = CType(CiscoNodevalue, Snmp_pp.TimeTicks).ValueAsInt64
+                                Nodevalue = CiscoNodevalue.ValueAsInt64
                             Case SmiSyntax.Opaque
 
                             Case SmiSyntax.NsapAddress

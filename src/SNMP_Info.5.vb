@@ -113,34 +113,28 @@ Partial Public Class SNMP_Info
                                 Select Case snFsyntax.SmiSyntax
                                     Case SmiSyntax.Counter32
                                         Dim c32 As Counter32 = snFsyntax
-                                        lngValue = CLng(lngValue)
                                         lngValue = c32.ValueAsInt64
 
                                     Case SmiSyntax.Counter64
                                         Dim c64 As Counter64 = snFsyntax
-                                        lngValue = CLng(lngValue)
                                         lngValue = c64.ValueAsInt64
 
                                     Case SmiSyntax.Gauge32
                                         Dim g32 As Gauge32 = snFsyntax
-                                        lngValue = CLng(lngValue)
                                         lngValue = g32.ValueAsInt64
 
                                     Case SmiSyntax.Integer
                                         Dim i32 As SnmpInt32 = snFsyntax
-                                        lngValue = CInt(lngValue)
                                         lngValue = i32.Value
 
 
                                     Case SmiSyntax.IpAddress
                                         Dim intIP As IpAddress = snFsyntax
-                                        lngValue = CStr(lngValue)
-                                        lngValue = CStr(intIP.ToString)
+                                        lngValue = intIP.ToString
 
                                     Case SmiSyntax.OctetString
 
                                         Dim s As OctetStr = snFsyntax
-                                        lngValue = CStr(lngValue)
                                         ' The physical address is rendered as two-digit hex
                                         ' pairs joined by colons. Bytes 0, 26, 43 become
                                         ' "00:1A:2B". All other strings use ToString.
@@ -165,7 +159,6 @@ Partial Public Class SNMP_Info
                                         End If
                                     Case SmiSyntax.TimeTicks
                                         Dim Gug As TimeTicks = snFsyntax
-                                        lngValue = CLng(lngValue)
                                         lngValue = Gug.ValueAsInt64
                                     Case SmiSyntax.endOfMibView
                                         ' do nothing

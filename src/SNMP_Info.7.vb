@@ -86,33 +86,27 @@ Partial Public Class SNMP_Info
                         Select Case Valuetest.SmiSyntax
                             Case Snmp_pp.SmiSyntax.Counter32
                                 Dim newsbytes As Snmp_pp.Counter32 = Valuetest
-                                VarValue = CLng(VarValue)
                                 ' ValueAsInt64 keeps unsigned 32-bit counters positive. A
                                 ' Counter32 at 4294967295 would not fit in an Integer but fits in
                                 ' a Long.
-                                VarValue = CType(newsbytes, Snmp_pp.SnmpUInt32).ValueAsInt64
+                                VarValue = newsbytes.ValueAsInt64
                             Case Snmp_pp.SmiSyntax.Counter64
                                 Dim newsbytes As Snmp_pp.Counter64 = Valuetest
-                                VarValue = CLng(VarValue)
-                                VarValue = CType(newsbytes, Snmp_pp.Counter64).ValueAsInt64
+                                VarValue = newsbytes.ValueAsInt64
                             Case Snmp_pp.SmiSyntax.Gauge32
                                 Dim newsbytes As Snmp_pp.Gauge32 = Valuetest
-                                VarValue = CLng(VarValue)
-                                VarValue = CType(newsbytes, Snmp_pp.SnmpUInt32).ValueAsInt64
+                                VarValue = newsbytes.ValueAsInt64
 
                             Case Snmp_pp.SmiSyntax.Integer
                                 Dim newsbytes As Snmp_pp.SnmpInt32 = Valuetest
-                                VarValue = CInt(VarValue)
-                                VarValue = CType(newsbytes, Snmp_pp.SnmpInt32).Value
+                                VarValue = newsbytes.Value
 
                             Case Snmp_pp.SmiSyntax.IpAddress
                                 Dim newsbytes As Snmp_pp.IpAddress = Valuetest
-                                VarValue = CStr(VarValue)
-                                VarValue = CType(newsbytes, Snmp_pp.Address).ToString
+                                VarValue = newsbytes.ToString
 
                             Case Snmp_pp.SmiSyntax.OctetString
                                 Dim newsbytes As Snmp_pp.OctetStr = Valuetest
-                                VarValue = CStr(VarValue)
                                 If OidArray(pos) = "1.3.6.1.2.1.2.2.1.6" Then
                                     Dim oct() As Byte
                                     VarValue = ""
@@ -133,8 +127,7 @@ Partial Public Class SNMP_Info
                                 End If
                             Case Snmp_pp.SmiSyntax.TimeTicks
                                 Dim newsbytes As Snmp_pp.TimeTicks = Valuetest
-                                VarValue = CLng(VarValue)
-                                VarValue = CType(newsbytes, Snmp_pp.SnmpUInt32).ValueAsInt64
+                                VarValue = newsbytes.ValueAsInt64
                             Case Snmp_pp.SmiSyntax.Opaque
 
                             Case Snmp_pp.SmiSyntax.NsapAddress

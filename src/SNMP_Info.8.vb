@@ -76,7 +76,7 @@ Partial Public Class SNMP_Info
                     Dim WertALL As Object = Nothing
                     Try
                         'snmp Daten einsammeln
-                        Result = oSnmp.Invoke(pdu, CType(sParams, SnmpTarget))
+                        Result = oSnmp.Invoke(pdu, sParams)
                         ' Each request holds exactly one variable binding, so the answer is always
                         ' at index 0.
                         SnmpDaten = Result.Vbs(0)
@@ -85,32 +85,26 @@ Partial Public Class SNMP_Info
                         Select Case SnmpData.SmiSyntax
                             Case SmiSyntax.Counter32
                                 Dim number As Counter32 = SnmpData
-                                WertALL = CLng(WertALL)
-                                WertALL = (CType(number, SnmpUInt32)).ValueAsInt64
+                                WertALL = number.ValueAsInt64
 
                             Case SmiSyntax.Counter64
                                 Dim number As Counter64 = SnmpData
-                                WertALL = CULng(WertALL)
                                 WertALL = number.Value
 
                             Case SmiSyntax.Gauge32
                                 Dim number As Gauge32 = SnmpData
-                                WertALL = CLng(WertALL)
-                                WertALL = (DirectCast(number, SnmpUInt32)).ValueAsInt64
+                                WertALL = number.ValueAsInt64
 
                             Case SmiSyntax.Integer
                                 Dim number As SnmpInt32 = SnmpData
-                                WertALL = CInt(WertALL)
                                 WertALL = number.Value
 
                             Case SmiSyntax.IpAddress
                                 Dim number As IpAddress = SnmpData
-                                WertALL = CType(WertALL, String)
-                                WertALL = (CType(number, Address)).ToString
+                                WertALL = number.ToString
 
                             Case SmiSyntax.OctetString
                                 Dim number As OctetStr = SnmpData
-                                WertALL = CType(WertALL, String)
                                 ' A physical address is written as colon-separated hex, e.g. bytes
                                 ' 0x00, 0x1B, 0x0A give "00:1B:0A".
                                 If SnmpString(i) = "1.3.6.1.2.1.2.2.1.6" Then
@@ -131,8 +125,7 @@ Partial Public Class SNMP_Info
                                 End If
                             Case SmiSyntax.TimeTicks
                                 Dim number As TimeTicks = SnmpData
-                                WertALL = CType(WertALL, Long)
-                                WertALL = (CType(number, SnmpUInt32)).ValueAsInt64
+                                WertALL = number.ValueAsInt64
                             Case SmiSyntax.Opaque
                                 'used to provide the capability to pass arbitrary ASN.1 syntax.
                                 'The encoded value is an octet string.

@@ -104,7 +104,7 @@ Partial Public Class SNMP_Info
                 ' An agent reply that is not TimeTicks makes this cast throw, and the general
                 ' Catch handles it.
                 Dim ssxx = DirectCast(ssx, TimeTicks)
-                Dim ssxxx As Long = DirectCast(ssxx, SnmpUInt32).ValueAsInt64
+                Dim ssxxx As Long = ssxx.ValueAsInt64
                 oid = Nothing
                 vb = Nothing
                 pdu = Nothing
@@ -160,7 +160,7 @@ Partial Public Class SNMP_Info
                 Dim svb As Vb = rp.Vbs(0)
                 Dim ssx As SnmpSyntax = svb.Value
                 Dim ssxx = DirectCast(ssx, TimeTicks)
-                Dim ssxxx As Long = DirectCast(ssxx, SnmpUInt32).ValueAsInt64
+                Dim ssxxx As Long = ssxx.ValueAsInt64
                 RaiseEvent ReturnSNMPUptime(ssxxx)
                 ReturnData.Status = True
                 ReturnData.Value = ssxxx

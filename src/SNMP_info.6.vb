@@ -134,32 +134,26 @@ Partial Public Class SNMP_Info
                                 Select Case sx.SmiSyntax
                                     Case SmiSyntax.Counter32
                                         Dim sxx As Counter32 = sx
-                                        value = CLng(value)
                                         value = sxx.ValueAsInt64
 
                                     Case SmiSyntax.Counter64
                                         Dim sxx As Counter64 = sx
-                                        value = CLng(value)
                                         value = sxx.ValueAsInt64
 
                                     Case SmiSyntax.Gauge32
                                         Dim sxx As Gauge32 = sx
-                                        value = CLng(value)
                                         value = sxx.ValueAsInt64
 
                                     Case SmiSyntax.Integer
                                         Dim sxx As SnmpInt32 = sx
-                                        value = CInt(value)
                                         value = sxx.Value
 
                                     Case SmiSyntax.IpAddress
                                         Dim sxx As Org.Snmp.Snmp_pp.IpAddress = sx
-                                        value = CStr(value)
                                         value = sxx.ToString()
 
                                     Case SmiSyntax.OctetString
                                         Dim sxx As OctetStr = sx
-                                        value = CStr(value)
 
                                         ' The hardware address becomes two upper-case hex digits
                                         ' per byte joined by colons. For example, bytes 0, 26, 255
