@@ -151,8 +151,6 @@ Partial Public Class SNMP_Info
                 _bytesInOid = New Oid(IfInOctets & "." & IfInterface)
                 _bytesOutOid = New Oid(IfOutOctets & "." & IfInterface)
 
-                Dim _bytesInVb As New Vb(_bytesInOid)
-                Dim _bytesOutVb As New Vb(_bytesOutOid)
 
                 Dim requestPdu As New Pdu(PduType.Get, _bytesInOid)
                 Dim requestPdu2 As New Pdu(PduType.Get, _bytesOutOid)
@@ -179,8 +177,6 @@ Partial Public Class SNMP_Info
                 ' between two polls, and a Counter32 wraps after 4294967295.
                 RaiseEvent ReturnSNMPInOut(Date.Now, ipaddress, IfInterface, mySnmpCounter32.ValueAsInt64, mySnmpCounter322.ValueAsInt64, False)
 
-                _bytesInVb = Nothing
-                _bytesOutVb = Nothing
                 requestPdu = Nothing
                 requestPdu2 = Nothing
                 response = Nothing
@@ -232,7 +228,6 @@ Partial Public Class SNMP_Info
                 ' The final ".1" reads only the table row with index 1.
                 _CiscoCPUOav = New Oid("1.3.6.1.4.1.9.9.109.1.1.1.1.5.1")
 
-                Dim _CiscoCPUOavVb As New Vb(_CiscoCPUOav)
 
                 Dim requestPdu As New Pdu(PduType.Get, _CiscoCPUOav)
 
@@ -249,7 +244,6 @@ Partial Public Class SNMP_Info
                 snmpSession.Dispose()
                 snmpSession = Nothing
                 _CiscoCPUOav = Nothing
-                _CiscoCPUOavVb = Nothing
                 requestPdu = Nothing
                 response = Nothing
                 responseVb = Nothing
@@ -283,7 +277,6 @@ Partial Public Class SNMP_Info
         Dim versionNumber As SnmpVersion
         Dim Target As CTarget
         Dim _NetappCPUOav As Oid
-        Dim _NetappCPUOavVb As Vb
         Dim requestPdu As Pdu
         Dim response As Pdu
         Dim responseVb As Vb
@@ -308,7 +301,6 @@ Partial Public Class SNMP_Info
 
             _NetappCPUOav = New Oid("1.3.6.1.4.1.789.1.2.1.3.0")
 
-            _NetappCPUOavVb = New Vb(_NetappCPUOav)
 
             requestPdu = New Pdu(PduType.Get, _NetappCPUOav)
 
@@ -331,7 +323,6 @@ Partial Public Class SNMP_Info
                 snmpSession = Nothing
             End If
             _NetappCPUOav = Nothing
-            _NetappCPUOavVb = Nothing
             requestPdu = Nothing
             response = Nothing
             responseVb = Nothing
@@ -361,7 +352,6 @@ Partial Public Class SNMP_Info
                 ' Like the Cisco reading, this expects a Gauge32 and returns 0 on any failure.
                 _FortinetCPUOav = New Oid("1.3.6.1.4.1.12356.1.8.0")
 
-                Dim _FrotinetCPUOavVb As New Vb(_FortinetCPUOav)
 
                 Dim requestPdu As New Pdu(PduType.Get, _FortinetCPUOav)
 
@@ -376,7 +366,6 @@ Partial Public Class SNMP_Info
                 snmpSession.Dispose()
                 snmpSession = Nothing
                 _FortinetCPUOav = Nothing
-                _FrotinetCPUOavVb = Nothing
                 requestPdu = Nothing
                 response = Nothing
                 responseVb = Nothing
@@ -419,7 +408,6 @@ Partial Public Class SNMP_Info
 
                 _CiscoOldCPUOav = New Oid("1.3.6.1.4.1.9.2.1.58.0")
 
-                Dim _CiscoOldCPUOavVb As New Vb(_CiscoOldCPUOav)
 
                 Dim requestPdu As New Pdu(PduType.Get, _CiscoOldCPUOav)
 
@@ -436,7 +424,6 @@ Partial Public Class SNMP_Info
                 snmpSession.Dispose()
                 snmpSession = Nothing
                 _CiscoOldCPUOav = Nothing
-                _CiscoOldCPUOavVb = Nothing
                 requestPdu = Nothing
                 response = Nothing
                 responseVb = Nothing

@@ -524,7 +524,6 @@ Partial Public Class SNMP_Info
 
                 ' Make a SNMP request (GET).
                 Dim o As Org.Snmp.Snmp_pp.Oid = New Org.Snmp.Snmp_pp.Oid("1.3.6.1.4.1.24681.1.2.1.0")
-                Dim vb As Org.Snmp.Snmp_pp.Vb = New Org.Snmp.Snmp_pp.Vb(o)
                 Dim pdu As Org.Snmp.Snmp_pp.Pdu = New Org.Snmp.Snmp_pp.Pdu(Org.Snmp.Snmp_pp.PduType.Get, o)
                 Dim response As Org.Snmp.Snmp_pp.Pdu = snmp.Invoke(pdu, SnmpTarget)
 
@@ -546,7 +545,6 @@ Partial Public Class SNMP_Info
                 snmp = Nothing
 
                 o = Nothing
-                vb = Nothing
                 pdu = Nothing
                 response = Nothing
                 tmp0 = Nothing

@@ -22,7 +22,6 @@ Partial Public Class SNMP_Info
                 Dim Version As SnmpVersion = SnmpVersion.Ver1
                 Dim snmp_Target As CTarget = New CTarget(SNMP_udp, Version, readcommunity, writecommunity)
                 Dim snmp_Oid As Oid = New Oid("1.3.6.1.4.1.24681.1.2.2.0")
-                Dim snmp_vb As Vb = New Vb(snmp_Oid)
                 Dim PDU As Pdu = New Pdu(Snmp_pp.PduType.Get, snmp_Oid)
                 Dim result As Pdu = SnmpObj.Invoke(PDU, snmp_Target)
                 Dim snmp_value As Snmp_pp.Vb = result.Vbs.Item(0)
@@ -44,7 +43,6 @@ Partial Public Class SNMP_Info
                 SnmpObj.Dispose()
                 SnmpObj = Nothing
                 snmp_Oid = Nothing
-                snmp_vb = Nothing
                 PDU = Nothing
                 result = Nothing
                 snmp_value = Nothing
@@ -76,7 +74,6 @@ Partial Public Class SNMP_Info
                 Dim Version As SnmpVersion = SnmpVersion.Ver1
                 Dim snmp_Target As CTarget = New CTarget(SNMP_udp, Version, readcommunity, writecommunity)
                 Dim snmp_Oid As Oid = New Oid("1.3.6.1.4.1.24681.1.2.3.0") ' Free memory
-                Dim snmp_vb As Vb = New Vb(snmp_Oid)
                 Dim PDU As Pdu = New Pdu(PduType.Get, snmp_Oid)
                 Dim result As Pdu = SnmpObj.Invoke(PDU, snmp_Target)
                 Dim snmp_value As Vb = result.Vbs.Item(0)
@@ -95,7 +92,6 @@ Partial Public Class SNMP_Info
                 SnmpObj.Dispose()
                 SnmpObj = Nothing
                 snmp_Oid = Nothing
-                snmp_vb = Nothing
                 PDU = Nothing
                 result = Nothing
                 snmp_value = Nothing
@@ -124,7 +120,6 @@ Partial Public Class SNMP_Info
                 Dim Version As SnmpVersion = SnmpVersion.Ver1
                 Dim snmp_Target As CTarget = New CTarget(SNMP_udp, Version, readcommunity, writecommunity)
                 Dim snmp_Oid As Oid = New Oid("1.3.6.1.4.1.9.9.48.1.1.1.5.1") ' Used Memory
-                Dim snmp_vb As Vb = New Vb(snmp_Oid)
                 Dim PDU As Pdu = New Pdu(PduType.Get, snmp_Oid)
                 Dim result As Pdu = SnmpObj.Invoke(PDU, snmp_Target)
                 Dim snmp_value As Vb = result.Vbs.Item(0)
@@ -135,7 +130,6 @@ Partial Public Class SNMP_Info
                 SnmpObj.Dispose()
                 SnmpObj = Nothing
                 snmp_Oid = Nothing
-                snmp_vb = Nothing
                 PDU = Nothing
                 result = Nothing
                 snmp_value = Nothing
@@ -166,7 +160,6 @@ Partial Public Class SNMP_Info
                 Dim Version As SnmpVersion = SnmpVersion.Ver1
                 Dim snmp_Target As CTarget = New CTarget(SNMP_udp, Version, readcommunity, writecommunity)
                 Dim snmp_Oid As Oid = New Oid("1.3.6.1.4.1.9.2.1.8.0")
-                Dim snmp_vb As Vb = New Vb(snmp_Oid)
                 Dim PDU As Pdu = New Pdu(PduType.Get, snmp_Oid)
                 Dim result As Pdu = SnmpObj.Invoke(PDU, snmp_Target)
                 Dim snmp_value As Vb = result.Vbs.Item(0)
@@ -177,7 +170,6 @@ Partial Public Class SNMP_Info
                 SnmpObj.Dispose()
                 SnmpObj = Nothing
                 snmp_Oid = Nothing
-                snmp_vb = Nothing
                 PDU = Nothing
                 result = Nothing
                 snmp_value = Nothing
@@ -207,7 +199,6 @@ Partial Public Class SNMP_Info
                 Dim Version As SnmpVersion = SnmpVersion.Ver1
                 Dim snmp_Target As CTarget = New CTarget(SNMP_udp, Version, readcommunity, writecommunity)
                 Dim snmp_Oid As Oid = New Oid("1.3.6.1.4.1.9.3.6.6.0")
-                Dim snmp_vb As Vb = New Vb(snmp_Oid)
                 Dim PDU As Pdu = New Pdu(PduType.Get, snmp_Oid)
                 Dim result As Pdu = SnmpObj.Invoke(PDU, snmp_Target)
                 Dim snmp_value As Vb = result.Vbs.Item(0)
@@ -218,7 +209,6 @@ Partial Public Class SNMP_Info
                 SnmpObj.Dispose()
                 SnmpObj = Nothing
                 snmp_Oid = Nothing
-                snmp_vb = Nothing
                 PDU = Nothing
                 result = Nothing
                 snmp_value = Nothing
@@ -304,7 +294,6 @@ Partial Public Class SNMP_Info
                 Dim Version As SnmpVersion = SnmpVersion.Ver1
                 Dim snmp_Target As CTarget = New CTarget(SNMP_udp, Version, readcommunity, writecommunity)
                 Dim snmp_Oid As Oid = New Oid("1.3.6.1.4.1.9.9.48.1.1.1.6.1") ' Free Memory
-                Dim snmp_vb As Vb = New Vb(snmp_Oid)
                 Dim PDU As Pdu = New Pdu(PduType.Get, snmp_Oid)
                 Dim result As Pdu = SnmpObj.Invoke(PDU, snmp_Target)
                 Dim snmp_value As Vb = result.Vbs.Item(0)
@@ -315,7 +304,6 @@ Partial Public Class SNMP_Info
                 SnmpObj.Dispose()
                 SnmpObj = Nothing
                 snmp_Oid = Nothing
-                snmp_vb = Nothing
                 PDU = Nothing
                 result = Nothing
                 snmp_value = Nothing

@@ -274,7 +274,6 @@ Partial Public Class SNMP_Info
     Public Function getSNMPipRoute(ByVal ipaddress As String, ByVal community As String, ByVal version As Integer) As SNMPWalkCollection
 
         Try
-            Dim route1 As New SNMPWalkCollection
             ' Returns the raw walk of the subtree without parsing rows, or Nothing after an
             ' exception.
             Return WalkSubTree(ipaddress, community, version, "1.3.6.1.2.1.4.21")
@@ -317,9 +316,8 @@ Partial Public Class SNMP_Info
                         net1 = list1.Find(Function(k As SNMP_ipnetToMediaTable) k.ID = id)
                         net1.PhysAddress = wdata.Value.ToString
                     Case oid.StartsWith("1.3.6.1.2.1.4.22.1.3.")
-                        Dim net1 As New SNMP_ipnetToMediaTable
+                        Dim net1 As SNMP_ipnetToMediaTable
                         net1 = list1.Find(Function(k As SNMP_ipnetToMediaTable) k.ID = id)
-                        Dim enc As New System.Text.UTF8Encoding
                         net1.IPAddress = wdata.Value.ToString
 
                 End Select
@@ -399,7 +397,7 @@ Partial Public Class SNMP_Info
                         net1 = list1.Find(Function(k As SNMP_BridgeTable) k.ID = id)
                         net1.dot1dTpFdbPort = CInt(wdata.Value.ToString)
                     Case oid.StartsWith("1.3.6.1.2.1.17.4.3.1.3.")
-                        Dim net1 As New SNMP_BridgeTable
+                        Dim net1 As SNMP_BridgeTable
                         net1 = list1.Find(Function(k As SNMP_BridgeTable) k.ID = id)
                         net1.dot1dTpFdbStatus = CInt(wdata.Value.ToString)
 

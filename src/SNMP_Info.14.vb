@@ -211,7 +211,6 @@ Partial Public Class SNMP_Info
                             Dim IPHex As String = ""
                             Dim parts() As String = Split(CStr(s.Value), ".")
                             Value1 = System.Net.IPAddress.Parse(s.Value.ToString).GetAddressBytes()
-                            Value1 = BitConverter.GetBytes(CInt(parts(0)))
                             IPHex = Chr(CInt(parts(0)))
                             IPHex += Chr(CInt(parts(1)))
                             IPHex += Chr(CInt(parts(2)))

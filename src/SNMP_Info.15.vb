@@ -76,9 +76,6 @@ Partial Public Class SNMP_Info
                 Dim vbArray As Org.Snmp.Snmp_pp.Vb() = Nothing
                 If response.Count > 0 Then
                     vbArray = response.Vbs 'arrays of VBs
-                    For index As Integer = 0 To response.Count - 1
-                        Dim vb As Org.Snmp.Snmp_pp.Vb = response(index)
-                    Next
                 End If
 
                 ' Status True with Value Nothing means the agent answered with no bindings.
@@ -190,9 +187,6 @@ Partial Public Class SNMP_Info
                     Case Snmp_pp.SmiSyntax.OctetString
                         Try
                             Dim vtemp As Org.Snmp.Snmp_pp.OctetStr = syntax
-                            Dim oid As String = local_oid.Oid.ToString()
-                            If oid.StartsWith("1.3.6.1.4.1.9.9.42.1.2.2") Then
-                            End If
                             objuint = vtemp.ToString()
                             byteArray = vtemp.Bytes
                         Catch ex As Exception
@@ -429,9 +423,6 @@ Partial Public Class SNMP_Info
                 If response.Count > 0 Then
                     vbArray = response.Vbs 'arrays of VBs
                     pcArray.Add(vbArray)
-                    For index As Integer = 0 To response.Count - 1
-                        Dim vb As Org.Snmp.Snmp_pp.Vb = response(index)
-                    Next
                 End If
                 ' The next request starts from the OIDs just returned, so each pass moves every
                 ' column one row further.

@@ -16,7 +16,6 @@ Partial Public Class SNMP_Info
     Public Function getHostRessources_CPU_OIDS(ipaddress As String, Community As String, Version As Integer) As SNMPWalkCollection
 
         Try
-            Dim vbcoll As New ArrayList
             Dim STyps As New SNMPWalkCollection
             STyps = WalkSubTree(ipaddress, Community, Version, "1.3.6.1.2.1.25.3.3.1.2")
 

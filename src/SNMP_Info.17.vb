@@ -195,7 +195,6 @@ Partial Public Class SNMP_Info
             Dim target As CTarget
             Dim o As Oid
             Dim requestPdu As Pdu
-            Dim varBind As Vb
 
             Dim responsePdu As Pdu
             Dim val As String
@@ -211,7 +210,6 @@ Partial Public Class SNMP_Info
             ' Timeout is passed straight to the target. The read community is used for the Get.
             target = New CTarget(adres, snmpVer, readcommunity, "", 3, Timeout)
             o = New Oid(OID)
-            varBind = New Vb(o)
             requestPdu = New Pdu(PduType.Get, o)
             responsePdu = snmpSession.Invoke(requestPdu, target)
             Dim vbc As Vb = responsePdu.Vbs(0)
@@ -221,7 +219,6 @@ Partial Public Class SNMP_Info
 
             snmpSession = Nothing
             o = Nothing
-            varBind = Nothing
             requestPdu = Nothing
             responsePdu = Nothing
             vbc = Nothing
@@ -242,11 +239,10 @@ Partial Public Class SNMP_Info
     ''' </summary>
     Public Function SNMPGetData(ByVal ipaddress As String, ByVal readcommunity As String, ByVal version As Integer, ByVal OID As String, Optional ByVal Timeout As Integer = 5000) As FGGeneral.SNMP_Walk_Data
         Dim datalist As List(Of FGGeneral.SNMP_Walk_Data) = New List(Of FGGeneral.SNMP_Walk_Data)
-        Dim val As Byte() = Nothing
         Dim snmpSession As Snmp
         Try
             snmpSession = New Snmp(False)
-            Dim adres As UdpAddress = New UdpAddress(ipaddress), target As CTarget, o As Oid, requestPdu As Pdu, varBind As Vb, responsePdu As Pdu
+            Dim adres As UdpAddress = New UdpAddress(ipaddress), target As CTarget, o As Oid, requestPdu As Pdu, responsePdu As Pdu
             Dim snmpVer As SnmpVersion
             If (version = 1) Then
                 snmpVer = SnmpVersion.Ver1
@@ -255,19 +251,15 @@ Partial Public Class SNMP_Info
             End If
             target = New CTarget(adres, snmpVer, readcommunity, "", 3, Timeout)
             o = New Oid(OID)
-            varBind = New Vb(o)
             requestPdu = New Pdu(PduType.Get, o)
             responsePdu = snmpSession.Invoke(requestPdu, target)
             Dim vbc As Vb = responsePdu.Vbs(0)
             Dim snmptag As SnmpSyntax = vbc.Value
-            Dim sv As String
-            sv = snmptag.ToString()
             datalist = SNMPValToWalkData(responsePdu.Vbs)
             snmpSession.Dispose()
 
             snmpSession = Nothing
             o = Nothing
-            varBind = Nothing
             requestPdu = Nothing
             responsePdu = Nothing
             vbc = Nothing
@@ -290,17 +282,15 @@ Partial Public Class SNMP_Info
         Dim snmpSession As Snmp
         Try
             snmpSession = New Snmp(False)
-            Dim adres As UdpAddress = New UdpAddress(ipaddress), target As CTarget, o As Oid, requestPdu As Pdu, varBind As Vb, responsePdu As Pdu
+            Dim adres As UdpAddress = New UdpAddress(ipaddress), target As CTarget, o As Oid, requestPdu As Pdu, responsePdu As Pdu
             Dim snmpVer As SnmpVersion
             If version = 1 Then snmpVer = SnmpVersion.Ver1 Else If version = 2 Then snmpVer = SnmpVersion.Ver2
             target = New CTarget(adres, snmpVer, readcommunity, "", 3, Timeout)
             o = New Oid(OID)
-            varBind = New Vb(o)
             requestPdu = New Pdu(PduType.Get, o)
             responsePdu = snmpSession.Invoke(requestPdu, target)
             Dim vbc As Vb = responsePdu.Vbs(0)
             Dim snmptag As SnmpSyntax = vbc.Value
-            Dim sv As String = snmptag.ToString()
             ' TimeTicks count hundredths of a second, e.g. 360000 is one hour. Any other syntax
             ' leaves the result at 0, which is also what a failure returns.
             If (snmptag.SmiSyntax = SmiSyntax.TimeTicks) Then
@@ -313,7 +303,6 @@ Partial Public Class SNMP_Info
 
             snmpSession = Nothing
             o = Nothing
-            varBind = Nothing
             requestPdu = Nothing
             responsePdu = Nothing
             vbc = Nothing
@@ -332,7 +321,6 @@ Partial Public Class SNMP_Info
     Public Function readLatestIPSLA_MonitorValue(ByVal ipaddress As String, ByVal readcommunity As String, ByVal version As Integer, ByVal MonitorIndex As Integer) As FGGeneral.SNMP_Data
         Dim result As New FGGeneral.SNMP_Data
         Try
-nextmonitortest:
             Dim LatestMonitorValuetemp As String = SNMPGet(ipaddress, readcommunity, version, "1.3.6.1.4.1.9.9.42.1.2.10.1.2." & MonitorIndex)
             Dim LatestMonitorValue As String = SNMPGet(ipaddress, readcommunity, version, "1.3.6.1.4.1.9.9.42.1.2.10.1.1." & MonitorIndex)
             ' A status of "1" counts as a good result. Any other code is copied into StatusText

@@ -85,10 +85,7 @@ Partial Public Class SNMP_Info
                                 SmiSyntax.noSuchInstance
                                 Try
                                     Dim os As OctetStr = obj
-                                    Dim strOID = varBind.Oid.ToString
-                                    If strOID.StartsWith("1.3.6.1.4.1.9.9.42.1.2.2") Then
 
-                                    End If
 
                                     For Each b As Byte In os.Bytes
                                         ' Any control byte other than LF (10) or CR (13) marks the
@@ -106,7 +103,6 @@ Partial Public Class SNMP_Info
                                         ' Each byte becomes two uppercase hex digits, joined by
                                         ' colons. For example, bytes 0, 26, 255 give "00:1A:FF".
                                         ' Hex returns a single digit below 16, hence the padding.
-                                        Dim b() As Byte = os.Bytes
                                         For Each i As Byte In os.Bytes
                                             Dim h = Hex(i)
                                             If h.Length <> 2 Then h = "0" & h
@@ -185,8 +181,6 @@ Partial Public Class SNMP_Info
             Catch ex As Exception
                 ' Any exception inside the walk still returns the entries collected so far.
                 ' Nothing is returned only when none were collected.
-                If Not IsNothing(ex.InnerException) Then
-                End If
                 If ret.Count > 0 Then Return ret
                 Return Nothing
 
@@ -279,9 +273,6 @@ Partial Public Class SNMP_Info
                             SmiSyntax.noSuchInstance
                             Try
                                 Dim os As OctetStr = obj
-                                Dim strOID = varBind.Oid.ToString
-                                If strOID.StartsWith("1.3.6.1.4.1.9.9.42.1.2.2") Then
-                                End If
 
                                 value = os.ToString
                                 ' Raw keeps the unconverted bytes for octet strings only and stays
@@ -346,8 +337,6 @@ Partial Public Class SNMP_Info
                 Loop
                 Return ret
             Catch ex As Exception
-                If Not IsNothing(ex.InnerException) Then
-                End If
                 ' Partial results survive a failed request here, just as in the first walk.
                 If ret.Count > 0 Then Return ret
                 Return Nothing

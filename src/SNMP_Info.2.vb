@@ -27,7 +27,6 @@ Partial Public Class SNMP_Info
                 ' MIB-II sysContact. The trailing .0 selects the scalar instance; without it a Get
                 ' finds no object.
                 Dim strSNMP_Oid As Oid = New Oid("1.3.6.1.2.1.1.4.0")
-                Dim vb As Vb = New Vb(strSNMP_Oid)
                 Dim TargetPdu As Pdu = New Pdu(Snmp_pp.PduType.Get, strSNMP_Oid)
                 Dim resultPdu As Pdu = snmp.Invoke(TargetPdu, ctarget)
                 Dim resultVb As Vb = resultPdu.Vbs(0)
@@ -42,7 +41,6 @@ Partial Public Class SNMP_Info
                 mySNMPValue.Value = oct.ToString
                 mySNMPValue.DataType = s.SmiSyntax.ToString
                 strSNMP_Oid = Nothing
-                vb = Nothing
                 TargetPdu = Nothing
                 resultPdu = Nothing
                 resultVb = Nothing
@@ -89,7 +87,6 @@ Partial Public Class SNMP_Info
                 Dim Version As Snmp_pp.SnmpVersion = SnmpVersion.Ver1
                 Dim ctarget As New CTarget(targetAddress, Version, readcommunity, writeCommunity)
                 Dim strSNMP_Oid As Oid = New Oid("1.3.6.1.2.1.1.5.0")
-                Dim vb As Vb = New Vb(strSNMP_Oid)
                 Dim TargetPdu As Pdu = New Pdu(Snmp_pp.PduType.Get, strSNMP_Oid)
                 Dim resultPdu As Pdu = snmp.Invoke(TargetPdu, ctarget)
                 Dim resultVb As Vb = resultPdu.Vbs(0)
@@ -104,7 +101,6 @@ Partial Public Class SNMP_Info
                 mySNMPValue.Value = Val
                 mySNMPValue.DataType = s.SmiSyntax.ToString
                 strSNMP_Oid = Nothing
-                vb = Nothing
                 TargetPdu = Nothing
                 resultPdu = Nothing
                 resultVb = Nothing
@@ -149,7 +145,6 @@ Partial Public Class SNMP_Info
                 Dim Version As Snmp_pp.SnmpVersion = SnmpVersion.Ver1
                 Dim ctarget As New CTarget(targetAddress, Version, readcommunity, writeCommunity)
                 Dim strSNMP_Oid As Oid = New Oid("1.3.6.1.2.1.1.6.0")
-                Dim vb As Vb = New Vb(strSNMP_Oid)
                 Dim TargetPdu As Pdu = New Pdu(Snmp_pp.PduType.Get, strSNMP_Oid)
                 Dim resultPdu As Pdu = snmp.Invoke(TargetPdu, ctarget)
                 Dim resultVb As Vb = resultPdu.Vbs(0)
@@ -165,7 +160,6 @@ Partial Public Class SNMP_Info
                 mySNMPValue.Value = oct.ToString
                 mySNMPValue.DataType = s.SmiSyntax.ToString
                 strSNMP_Oid = Nothing
-                vb = Nothing
                 TargetPdu = Nothing
                 resultPdu = Nothing
                 resultVb = Nothing
@@ -215,7 +209,6 @@ Partial Public Class SNMP_Info
                 End Select
                 Dim ctarget As New CTarget(targetAddress, theversion, readcommunity, writeCommunity)
                 Dim strSNMP_Oid As Oid = New Oid(OID)
-                Dim vb As Vb = New Vb(strSNMP_Oid)
                 Dim TargetPdu As Pdu = New Pdu(Snmp_pp.PduType.Get, strSNMP_Oid)
                 Dim resultPdu As Pdu = snmp.Invoke(TargetPdu, ctarget)
                 ' The request holds one varbind, so the answer is read from index 0 only.
@@ -262,7 +255,6 @@ Partial Public Class SNMP_Info
                     Case Snmp_pp.SmiSyntax.NsapAddress
                 End Select
                 strSNMP_Oid = Nothing
-                vb = Nothing
                 TargetPdu = Nothing
                 resultPdu = Nothing
                 resultVb = Nothing
@@ -314,7 +306,6 @@ Partial Public Class SNMP_Info
                 Dim theversion As Snmp_pp.SnmpVersion = If(version = 2, SnmpVersion.Ver2, SnmpVersion.Ver1)
                 Dim ctarget As New CTarget(targetAddress, theversion, readcommunity, writeCommunity)
                 Dim strSNMP_Oid As Oid = New Oid(OID)
-                Dim vb As Vb = New Vb(strSNMP_Oid)
                 Dim TargetPdu As Pdu = New Pdu(Snmp_pp.PduType.GetNext, strSNMP_Oid)
                 Dim resultPdu As Pdu = snmp.Invoke(TargetPdu, ctarget)
                 Dim resultVb As Vb = resultPdu.Vbs(0)
@@ -355,7 +346,6 @@ Partial Public Class SNMP_Info
                     Case Snmp_pp.SmiSyntax.NsapAddress
                 End Select
                 strSNMP_Oid = Nothing
-                vb = Nothing
                 TargetPdu = Nothing
                 resultPdu = Nothing
                 resultVb = Nothing

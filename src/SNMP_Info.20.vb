@@ -17,7 +17,6 @@ Partial Public Class SNMP_Info
 			Dim Key As Object
 			dic.Add("1.3.6", "system")
 
-			Dim PriorOID As Oid = Nothing
 			Dim CompleteTable = New SNMPWalkCollection()
 
 			' Loops over a copy because the loop body adds keys, and a Hashtable cannot change
@@ -68,7 +67,6 @@ Partial Public Class SNMP_Info
 								Dim val As Object = Nothing
 								Select Case typ.SmiSyntax
 									Case SmiSyntax.OctetString
-										Dim oct As OctetStr = typ
 
 									Case SmiSyntax.Counter32
 										Try
@@ -111,10 +109,7 @@ Partial Public Class SNMP_Info
 									Case SmiSyntax.OctetString, SmiSyntax.UInteger32
 										Try
 											Dim oct As OctetStr = typ
-											Dim s As String = resultPair.Oid.ToString()
 
-											If s.StartsWith("1.3.6.1.4.1.9.9.42.1.2.2") Then
-											End If
 											Dim bSplitHex As Boolean
 
 											For Each diBytes As Byte In oct.Bytes
@@ -129,7 +124,6 @@ Partial Public Class SNMP_Info
 												End If
 											Next diBytes
 											If bSplitHex Then
-												Dim b() As Byte = oct.Bytes
 												Dim x As String
 												For Each bByte As Byte In oct.Bytes
 													x = Hex(bByte)
@@ -175,10 +169,6 @@ Partial Public Class SNMP_Info
 								' Every stored value ends up as text or Nothing. Types with no
 								' case above (string, binary, opaque, null, void) store Nothing.
 								val = CType(val, String)
-								If Not IsNothing(PriorOID) Then
-									If vb.ToString = PriorOID.ToString Then
-									End If
-								End If
 
 								Dim newWalkData As New SNMP_Walk_Data
 								newWalkData.OID = resultPair.Oid.ToString()
@@ -201,15 +191,12 @@ Partial Public Class SNMP_Info
 						If Not myOid.StartsWith(oid2) Then
 							Exit Do
 						End If
-						PriorOID = myOid
 						' The next request carries the binding just returned, so GetNext moves one
 						' entry beyond it each pass.
 						pdu = pdu.Clone(vb)
 					Loop
 					Walk = CompleteTable
 				Catch ex As Exception
-					If Not IsNothing(ex.InnerException) Then
-					End If
 					RaiseEvent ReturnError("Walk", "Error : " & ex.Message.ToString)
 					' If a failure happens mid-walk, the entries gathered so far are still
 					' returned; Nothing is returned only when none were gathered.
@@ -241,7 +228,6 @@ Partial Public Class SNMP_Info
 			' Listeners get a progress message through the error event even when nothing has
 			' failed.
 			RaiseEvent ReturnError("Walk2", "Starting")
-			Dim PriorOID As Oid = Nothing
 			Dim CompleteTable As New List(Of SNMP_Walk_Data)
 
 			'set default Timeout and Reties
@@ -277,7 +263,6 @@ Partial Public Class SNMP_Info
 								Dim val As Object = Nothing
 								Select Case typ.SmiSyntax
 									Case SmiSyntax.OctetString
-										Dim oct As OctetStr = typ
 
 									Case SmiSyntax.Counter32
 										Try
@@ -320,10 +305,7 @@ Partial Public Class SNMP_Info
 									Case SmiSyntax.OctetString, SmiSyntax.UInteger32
 										Try
 											Dim oct As OctetStr = typ
-											Dim s As String = resultPair.Oid.ToString()
 
-											If s.StartsWith("1.3.6.1.4.1.9.9.42.1.2.2") Then
-											End If
 											Dim bSplitHex As Boolean
 
 											For Each diBytes As Byte In oct.Bytes
@@ -335,7 +317,6 @@ Partial Public Class SNMP_Info
 												End If
 											Next diBytes
 											If bSplitHex Then
-												Dim b() As Byte = oct.Bytes
 												Dim x As String
 												For Each bByte As Byte In oct.Bytes
 													x = Hex(bByte)
@@ -376,10 +357,6 @@ Partial Public Class SNMP_Info
 								End Select
 								val = CType(val, String)
 
-								If Not IsNothing(PriorOID) Then
-									If vb.ToString = PriorOID.ToString Then
-									End If
-								End If
 
 								Dim newWalkData As New SNMP_Walk_Data
 								newWalkData.OID = resultPair.Oid.ToString()
@@ -397,14 +374,11 @@ Partial Public Class SNMP_Info
 						If Not myOid.StartsWith(oid2) Then
 							Exit Do
 						End If
-						PriorOID = myOid
 						pdu = pdu.Clone(vb)
 					Loop
 					Walk2 = CompleteTable
 				Catch ex As Exception
 					RaiseEvent ReturnError("Walk2", "Error : " & ex.Message.ToString)
-					If Not IsNothing(ex.InnerException) Then
-					End If
 					If CompleteTable.Count > 0 Then
 						Walk2 = CompleteTable
 					Else

@@ -10,22 +10,17 @@ Partial Public Class SNMP_Info
             Org.Snmp.Snmp_pp.SnmpTarget.DefaultRetries = _GlobalRetries
             Dim s As Org.Snmp.Snmp_pp.Snmp = Nothing
             Try
-                If version = 3 Then
-                End If
                 s = New Org.Snmp.Snmp_pp.Snmp(True)
-                Dim user As Org.Snmp.Snmp_pp.USM = Org.Snmp.Snmp_pp.V3MP.Instance.Usm
                 Org.Snmp.Snmp_pp.V3MP.Instance.Usm.AddUsmUser(SNMP_V3User, Org.Snmp.Snmp_pp.AuthProtocol.SHA, Org.Snmp.Snmp_pp.PrivProtocol.DES, SNMP_V3AuthPassword, SNMP_V3PrivPassword)
 
                 Dim statusoid As Org.Snmp.Snmp_pp.Oid = New Org.Snmp.Snmp_pp.Oid("1.3.6.1.2.1.1.1.0")
 
                 Dim address = New Org.Snmp.Snmp_pp.UdpAddress(ipaddress)
-                Dim version1 = Org.Snmp.Snmp_pp.SnmpVersion.Ver3
                 Dim target = New Org.Snmp.Snmp_pp.UTarget(address, SNMP_V3User, Org.Snmp.Snmp_pp.SecurityModel.USM)
                 Dim requestpdu As Org.Snmp.Snmp_pp.Pdu = New Org.Snmp.Snmp_pp.Pdu(Org.Snmp.Snmp_pp.PduType.Get, statusoid)
                 requestpdu.SecurityLevel = Org.Snmp.Snmp_pp.SecurityLevel.AUTH_PRIV
                 Dim responsepdu As Org.Snmp.Snmp_pp.Pdu = s.Invoke(requestpdu, target)
 
-                Dim oid As Org.Snmp.Snmp_pp.Oid = responsepdu.Vbs(0).Oid
                 Dim data As Org.Snmp.Snmp_pp.SnmpSyntax = responsepdu.Vbs(0).Value
 
                 Dim TOID As Org.Snmp.Snmp_pp.OctetStr = CType(data, Org.Snmp.Snmp_pp.OctetStr)
@@ -41,7 +36,6 @@ Partial Public Class SNMP_Info
                 statusoid = Nothing
                 requestpdu = Nothing
                 responsepdu = Nothing
-                oid = Nothing
                 data = Nothing
 
                 Return TReturn

@@ -58,7 +58,6 @@ Partial Public Class SNMP_Info
                             ' An empty or missing description is stored as "" so the field is
                             ' never left unset for a matched interface.
                             If Not String.IsNullOrEmpty(SNMPData.Value) Then
-                                Dim encoding As UTF8Encoding = New UTF8Encoding
                                 FGInterface.NodeDescr = SNMPData.Value.ToString
                             Else
                                 FGInterface.NodeDescr = ""
@@ -203,7 +202,6 @@ Partial Public Class SNMP_Info
                         End Try
                     Case SNMPData.OID.StartsWith("1.3.6.1.2.1.2.2.1.15.") 'ifInUnknownProto
                         Try
-                            VarStruct = Split(SNMPData.OID, ".")
                             NodeIndex = CLng(VarStruct(VarStruct.Length - 1))
                             Dim FGInterface As SNMP_IfIndexOperationalStatus = SNMP_InterfaceList.Find(Function(S As SNMP_IfIndexOperationalStatus) S.NodeIndex = NodeIndex)
                             If Not IsNothing(FGInterface) Then
@@ -214,7 +212,6 @@ Partial Public Class SNMP_Info
                         End Try
                     Case SNMPData.OID.StartsWith("1.3.6.1.2.1.2.2.1.16.") 'ifOutOctets (Int)
                         Try
-                            VarStruct = Split(SNMPData.OID, ".")
                             NodeIndex = CLng(VarStruct(VarStruct.Length - 1))
                             Dim FGInterface As SNMP_IfIndexOperationalStatus = SNMP_InterfaceList.Find(Function(S As SNMP_IfIndexOperationalStatus) S.NodeIndex = NodeIndex)
                             If Not IsNothing(FGInterface) Then
@@ -225,7 +222,6 @@ Partial Public Class SNMP_Info
                         End Try
                     Case SNMPData.OID.StartsWith("1.3.6.1.2.1.2.2.1.17.") 'ifOutUcastPkts
                         Try
-                            VarStruct = Split(SNMPData.OID, ".")
                             NodeIndex = CLng(VarStruct(VarStruct.Length - 1))
                             Dim FGInterface As SNMP_IfIndexOperationalStatus = SNMP_InterfaceList.Find(Function(S As SNMP_IfIndexOperationalStatus) S.NodeIndex = NodeIndex)
                             If Not IsNothing(FGInterface) Then
@@ -236,7 +232,6 @@ Partial Public Class SNMP_Info
                         End Try
                     Case SNMPData.OID.StartsWith("1.3.6.1.2.1.2.2.1.18.") 'ifOutNUcastPkts
                         Try
-                            VarStruct = Split(SNMPData.OID, ".")
                             NodeIndex = CLng(VarStruct(VarStruct.Length - 1))
                             Dim FGInterface As SNMP_IfIndexOperationalStatus = SNMP_InterfaceList.Find(Function(S As SNMP_IfIndexOperationalStatus) S.NodeIndex = NodeIndex)
                             If Not IsNothing(FGInterface) Then
@@ -247,7 +242,6 @@ Partial Public Class SNMP_Info
                         End Try
                     Case SNMPData.OID.StartsWith("1.3.6.1.2.1.2.2.1.19.") 'ifOutDiscards
                         Try
-                            VarStruct = Split(SNMPData.OID, ".")
                             NodeIndex = CLng(VarStruct(VarStruct.Length - 1))
                             Dim FGInterface As SNMP_IfIndexOperationalStatus = SNMP_InterfaceList.Find(Function(S As SNMP_IfIndexOperationalStatus) S.NodeIndex = NodeIndex)
                             If Not IsNothing(FGInterface) Then
@@ -258,7 +252,6 @@ Partial Public Class SNMP_Info
                         End Try
                     Case SNMPData.OID.StartsWith("1.3.6.1.2.1.2.2.1.20.") 'ifOutErrors
                         Try
-                            VarStruct = Split(SNMPData.OID, ".")
                             NodeIndex = CLng(VarStruct(VarStruct.Length - 1))
                             Dim FGInterface As SNMP_IfIndexOperationalStatus = SNMP_InterfaceList.Find(Function(S As SNMP_IfIndexOperationalStatus) S.NodeIndex = NodeIndex)
                             If Not IsNothing(FGInterface) Then
@@ -269,7 +262,6 @@ Partial Public Class SNMP_Info
                         End Try
                     Case SNMPData.OID.StartsWith("1.3.6.1.2.1.2.2.1.21.") 'ifOutQLen
                         Try
-                            VarStruct = Split(SNMPData.OID, ".")
                             NodeIndex = CLng(VarStruct(VarStruct.Length - 1))
                             Dim FGInterface As SNMP_IfIndexOperationalStatus = SNMP_InterfaceList.Find(Function(S As SNMP_IfIndexOperationalStatus) S.NodeIndex = NodeIndex)
                             If Not IsNothing(FGInterface) Then
@@ -280,7 +272,6 @@ Partial Public Class SNMP_Info
                         End Try
                     Case SNMPData.OID.StartsWith("1.3.6.1.2.1.2.2.1.22.") 'ifSpecific
                         Try
-                            VarStruct = Split(SNMPData.OID, ".")
                             NodeIndex = CLng(VarStruct(VarStruct.Length - 1))
                             Dim FGInterface As SNMP_IfIndexOperationalStatus = SNMP_InterfaceList.Find(Function(S As SNMP_IfIndexOperationalStatus) S.NodeIndex = NodeIndex)
                             If Not IsNothing(FGInterface) Then

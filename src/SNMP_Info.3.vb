@@ -65,7 +65,6 @@ Partial Public Class SNMP_Info
                 ' ifNumber.0. If the Get fails, SnmpResult1 stays Nothing and the next line throws
                 ' into the outer Catch. A reply that is not an Int32 fails the cast the same way.
                 Dim oid1 As New Snmp_pp.Oid("1.3.6.1.2.1.2.1.0")
-                Dim vb1 As New Snmp_pp.Vb(oid1)
                 Dim p1 As New Snmp_pp.Pdu(Snmp_pp.PduType.Get, oid1)
                 Dim SnmpResult1 As Snmp_pp.Pdu = Nothing
                 Try
@@ -90,7 +89,6 @@ Partial Public Class SNMP_Info
                         For j = 0 To arr_ItfStatus.Count - 1
                             Dim val As String = arr_ItfStatus(j) & "." & intNum
                             Dim oid As New Snmp_pp.Oid(val)
-                            Dim vb As New Snmp_pp.Vb(oid)
                             Dim p As New Snmp_pp.Pdu(Snmp_pp.PduType.Get, oid)
                             Dim SnmpResult As Snmp_pp.Pdu
                             Dim vv As Object = Nothing
@@ -201,7 +199,6 @@ Partial Public Class SNMP_Info
                         vv_StatusSNMP.Add(u)
                     Next
                 End If
-                vb1 = Nothing
                 p1 = Nothing
                 SnmpResult1 = Nothing
                 v1_v = Nothing

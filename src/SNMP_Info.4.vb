@@ -137,7 +137,6 @@ Partial Public Class SNMP_Info
                 ' The read community is passed for both community arguments.
                 Dim target As New CTarget(ip_address, VersionSystem, readcommunity, readcommunity)
                 Dim ifNumberOid As New Oid("1.3.6.1.2.1.2.1.0")
-                Dim ifNumberVb As New Vb(ifNumberOid)
                 Dim ifNumberPdu As New Pdu(PduType.Get, ifNumberOid)
                 Dim result1 As Pdu = Nothing
                 Try
@@ -158,7 +157,6 @@ Partial Public Class SNMP_Info
                 For x As Integer = 0 To CiscoOIDCommands.Count - 1
                     Dim FinalOIDNode As String = CiscoOIDCommands.Item(x) & "." & IfInterface
                     Dim oid2 As New Oid(FinalOIDNode)
-                    Dim vb2 As New Vb(oid2)
                     Dim pdu2 As New Pdu(PduType.Get, oid2)
                     Dim result2 As Pdu
                     Dim Nodevalue As Object = Nothing
@@ -278,7 +276,6 @@ Partial Public Class SNMP_Info
                     Nodevalue = Nothing
                 Next
 
-                ifNumberVb = Nothing
                 ifNumberPdu = Nothing
                 result1 = Nothing
                 nextVb = Nothing

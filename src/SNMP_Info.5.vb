@@ -60,7 +60,6 @@ Partial Public Class SNMP_Info
 
                 'Perform Synchronous Snmp Get request using SnmpPP request generator logic
                 Dim oid2 As New Oid("1.3.6.1.2.1.2.1.0")
-                Dim snmp_vb As New Vb(oid2)
                 Dim reqPdu As New Pdu(PduType.Get, oid2)
 
                 Dim respPdu As Pdu = Nothing
@@ -99,7 +98,6 @@ Partial Public Class SNMP_Info
                             ' "1.3.6.1.2.1.2.2.1.2.3".
                             Dim strOid As String = oidlist(intOid) & "." & intIndex
                             Dim snFres As New Oid(strOid)
-                            Dim snFsetvb As New Vb(snFres)
                             Dim snFgetpdu As New Pdu(PduType.Get, snFres)
                             Dim snFrespPdu As Pdu
 
@@ -220,7 +218,6 @@ Partial Public Class SNMP_Info
 
                 End If
 
-                snmp_vb = Nothing
                 reqPdu = Nothing
                 respPdu = Nothing
                 vb = Nothing

@@ -72,7 +72,6 @@ Partial Public Class SNMP_Info
                     oidstr = OidArray.Item(pos) & "." & TempIfIndex.ToString
 
                     Dim ObjectIdentifier As New Snmp_pp.Oid(oidstr)
-                    Dim RetriveVB As Snmp_pp.Vb = New Snmp_pp.Vb(ObjectIdentifier)
 
                     Dim RetrivePDU As New Pdu(Snmp_pp.PduType.Get, ObjectIdentifier)
                     Dim VarValue As Object = Nothing

@@ -398,7 +398,6 @@ Partial Public Class SNMP_Info
             Dim SNMPVersion As Snmp_pp.SnmpVersion
 
             Try
-                Dim result3 As New ArrayList
                 Dim rttadmincoll As New SNMP_RttAdminCollection
 
                 SnmpToolkit = New Snmp_pp.Snmp(False)
@@ -422,7 +421,6 @@ Partial Public Class SNMP_Info
                 Dim result As Snmp_pp.Pdu
                 Dim vbstc As Snmp_pp.Vb
                 Dim valsnmp As Snmp_pp.SnmpSyntax
-                Dim valuesnmpstr
 
                 Dim strsplit1() As String
                 Dim splitstr As String
@@ -494,7 +492,6 @@ Partial Public Class SNMP_Info
                     End If
 
 
-                    valuesnmpstr = valsnmp
 
                     vb = result(0)
 

@@ -87,7 +87,6 @@ Partial Public Class SNMP_Info
                 ' sysUpTime.0 is TimeTicks in hundredths of a second, for example 360000 means one
                 ' hour.
                 Dim oid As Oid = New Oid("1.3.6.1.2.1.1.3.0")
-                Dim vb As Vb = New Vb(oid)
                 Dim pdu As Pdu = New Pdu(PduType.Get, oid)
                 Dim watch = New System.Diagnostics.Stopwatch()
                 watch.Start()
@@ -106,7 +105,6 @@ Partial Public Class SNMP_Info
                 Dim ssxx = DirectCast(ssx, TimeTicks)
                 Dim ssxxx As Long = ssxx.ValueAsInt64
                 oid = Nothing
-                vb = Nothing
                 pdu = Nothing
                 rp = Nothing
                 svb = Nothing
@@ -149,7 +147,6 @@ Partial Public Class SNMP_Info
                 Dim ta As CTarget = New CTarget(u, vr, readcommunity, writeCommunity)
 
                 Dim oid As Oid = New Oid("1.3.6.1.2.1.1.3.0")
-                Dim vb As Vb = New Vb(oid)
                 Dim pdu As Pdu = New Pdu(PduType.Get, oid)
                 Dim watch = New System.Diagnostics.Stopwatch()
                 watch.Start()
@@ -167,7 +164,6 @@ Partial Public Class SNMP_Info
                 ReturnData.DataType = ssx.SmiSyntax.ToString
                 ReturnData.ResponseTime = CInt(watch.ElapsedMilliseconds)
                 oid = Nothing
-                vb = Nothing
                 pdu = Nothing
                 rp = Nothing
                 svb = Nothing
@@ -223,7 +219,6 @@ Partial Public Class SNMP_Info
 
                 ' sysDescr.0 is an OctetString describing the device.
                 Dim oid As Oid = New Oid("1.3.6.1.2.1.1.1.0")
-                Dim vb As Vb = New Vb(oid)
                 Dim pdu As Pdu = New Pdu(PduType.Get, oid)
 
                 Dim rp As Pdu = s.Invoke(pdu, ta)
@@ -241,7 +236,6 @@ Partial Public Class SNMP_Info
                 ReturnData.DataType = ssx.SmiSyntax.ToString
 
                 oid = Nothing
-                vb = Nothing
                 pdu = Nothing
                 rp = Nothing
                 svb = Nothing
@@ -300,7 +294,6 @@ Partial Public Class SNMP_Info
 
                 ' sysObjectID.0 returns an OID, which is returned in text form.
                 Dim oid As Oid = New Oid("1.3.6.1.2.1.1.2.0")
-                Dim vb As Vb = New Vb(oid)
                 Dim pdu As Pdu = New Pdu(PduType.Get, oid)
 
                 Dim rp As Pdu = s.Invoke(pdu, ta)
@@ -314,7 +307,6 @@ Partial Public Class SNMP_Info
                 ReturnData.DataType = ssx.SmiSyntax.ToString
                 s.Dispose()
                 oid = Nothing
-                vb = Nothing
                 pdu = Nothing
                 rp = Nothing
                 svb = Nothing

@@ -78,7 +78,6 @@ Partial Public Class SNMP_Info
 
                 ' SNMP PDU
                 Dim oid As Oid = New Oid("1.3.6.1.2.1.2.1.0")
-                Dim vb As Vb = New Vb(oid)
                 ' GetNext from ifNumber.0 returns the object after it, normally the first ifIndex
                 ' of the table. A positive value there means at least one row exists.
                 Dim request As Pdu = New Pdu(PduType.GetNext, oid)
@@ -118,7 +117,6 @@ Partial Public Class SNMP_Info
 
 
                             oid = New Oid(ep)
-                            vb = New Vb(oid)
                             request = New Pdu(PduType.Get, oid)
 
                             Dim value As Object = Nothing
@@ -278,7 +276,6 @@ Partial Public Class SNMP_Info
                 End If
 
 
-                vb = Nothing
                 request = Nothing
                 response = Nothing
                 vbx = Nothing
