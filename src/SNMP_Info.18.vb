@@ -57,13 +57,13 @@ Partial Public Class SNMP_Info
                         ' The row comes from column 1 or 2, which a walk returns before column 3;
                         ' if no row has this port number, the exception makes the whole call
                         ' return Nothing.
-                        Dim lobPo As SNMP_lldpLocPortTable = LLDPLocalPortTable.Find(Function(x) x.lldpLocPortNum = PortNum)
-                        lobPo.lldpLocPortId = onerow.Value.ToString
+                        Dim lldpLocalPort As SNMP_lldpLocPortTable = LLDPLocalPortTable.Find(Function(x) x.lldpLocPortNum = PortNum)
+                        lldpLocalPort.lldpLocPortId = onerow.Value.ToString
 
                     Case onerow.OID.StartsWith("1.0.8802.1.1.2.1.3.7.1.4.")
                         PortNum = result(result.Length - 1)
-                        Dim lobPo As SNMP_lldpLocPortTable = LLDPLocalPortTable.Find(Function(x) x.lldpLocPortNum = PortNum)
-                        lobPo.lldpLocPortDesc = onerow.Value.ToString
+                        Dim lldpLocalPort As SNMP_lldpLocPortTable = LLDPLocalPortTable.Find(Function(x) x.lldpLocPortNum = PortNum)
+                        lldpLocalPort.lldpLocPortDesc = onerow.Value.ToString
 
                 End Select
 
@@ -122,50 +122,50 @@ Partial Public Class SNMP_Info
                         LocalPortNum = result(result.Length - 2)
                         ' A remote index is only unique within a local port, so the lookup needs
                         ' both keys.
-                        Dim lobPo As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
+                        Dim lldpRemTbl As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
                         ' Only column 4 creates rows, so values with no chassis subtype row before
                         ' them are dropped.
-                        If Not IsNothing(lobPo) Then
+                        If Not IsNothing(lldpRemTbl) Then
                             If Not String.IsNullOrEmpty(onerow.Value) Then
                                 ' Subtype 4 holds raw MAC octets; the other subtypes are kept as
                                 ' the text of Value.
-                                Select Case lobPo.lldpRemChassisIdSubtype
-                                    Case 4
-                                        lobPo.lldpRemChassisId = ByteToMacAddress(onerow.Raw)
+                                Select Case lldpRemTbl.lldpRemChassisIdSubtype
+                                    Case LldpChassisIdSubtype.mac_address
+                                        lldpRemTbl.lldpRemChassisId = ByteToMacAddress(onerow.Raw)
                                     Case Else
-                                        lobPo.lldpRemChassisId = CStr(onerow.Value)
+                                        lldpRemTbl.lldpRemChassisId = CStr(onerow.Value)
                                 End Select
                             Else
                                 ' An empty value gives an empty string rather than Nothing.
-                                lobPo.lldpRemChassisId = ""
+                                lldpRemTbl.lldpRemChassisId = ""
                             End If
                         End If
 
                     Case onerow.OID.StartsWith("1.0.8802.1.1.2.1.4.1.1.6.")
                         RemIndex = result(result.Length - 1)
                         LocalPortNum = result(result.Length - 2)
-                        Dim lobPo As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
-                        If Not IsNothing(lobPo) Then lobPo.lldpRemPortIdSubtype = onerow.Value
+                        Dim lldpRemTbl As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
+                        If Not IsNothing(lldpRemTbl) Then lldpRemTbl.lldpRemPortIdSubtype = onerow.Value
 
                     Case onerow.OID.StartsWith("1.0.8802.1.1.2.1.4.1.1.7.")
                         RemIndex = result(result.Length - 1)
                         LocalPortNum = result(result.Length - 2)
-                        Dim lobPo As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
-                        If Not IsNothing(lobPo) Then
+                        Dim lldpRemTbl As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
+                        If Not IsNothing(lldpRemTbl) Then
                             ' Port id subtype 3 is a MAC address and is built from the raw octets
                             ' rather than the string value.
-                            Select Case lobPo.lldpRemPortIdSubtype
+                            Select Case lldpRemTbl.lldpRemPortIdSubtype
                                 Case 3
                                     If Not String.IsNullOrEmpty(onerow.Value) Then
-                                        lobPo.lldpRemPortId = ByteToMacAddress(onerow.Raw)
+                                        lldpRemTbl.lldpRemPortId = ByteToMacAddress(onerow.Raw)
                                     Else
-                                        lobPo.lldpRemPortId = ""
+                                        lldpRemTbl.lldpRemPortId = ""
                                     End If
                                 Case Else
                                     If Not String.IsNullOrEmpty(onerow.Value) Then
-                                        lobPo.lldpRemPortId = CStr(onerow.Value)
+                                        lldpRemTbl.lldpRemPortId = CStr(onerow.Value)
                                     Else
-                                        lobPo.lldpRemPortId = ""
+                                        lldpRemTbl.lldpRemPortId = ""
                                     End If
 
                             End Select
@@ -174,45 +174,45 @@ Partial Public Class SNMP_Info
                     Case onerow.OID.StartsWith("1.0.8802.1.1.2.1.4.1.1.8.")
                         RemIndex = result(result.Length - 1)
                         LocalPortNum = result(result.Length - 2)
-                        Dim lobPo As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
-                        If Not IsNothing(lobPo) Then
+                        Dim lldpRemTbl As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
+                        If Not IsNothing(lldpRemTbl) Then
                             If Not String.IsNullOrEmpty(onerow.Value) Then
                                 ' Trim removes surrounding spaces from the text.
-                                lobPo.lldpRemPortDesc = Trim(CStr(onerow.Value))
+                                lldpRemTbl.lldpRemPortDesc = Trim(CStr(onerow.Value))
                             Else
-                                lobPo.lldpRemPortDesc = ""
+                                lldpRemTbl.lldpRemPortDesc = ""
                             End If
                         End If
 
                     Case onerow.OID.StartsWith("1.0.8802.1.1.2.1.4.1.1.9.")
                         RemIndex = result(result.Length - 1)
                         LocalPortNum = result(result.Length - 2)
-                        Dim lobPo As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
-                        If Not IsNothing(lobPo) Then
+                        Dim lldpRemTbl As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
+                        If Not IsNothing(lldpRemTbl) Then
                             If Not String.IsNullOrEmpty(onerow.Value) Then
-                                lobPo.lldpRemSysName = Trim(CStr(onerow.Value))
+                                lldpRemTbl.lldpRemSysName = Trim(CStr(onerow.Value))
                             Else
-                                lobPo.lldpRemSysName = ""
+                                lldpRemTbl.lldpRemSysName = ""
                             End If
                         End If
 
                     Case onerow.OID.StartsWith("1.0.8802.1.1.2.1.4.1.1.10.")
                         RemIndex = result(result.Length - 1)
                         LocalPortNum = result(result.Length - 2)
-                        Dim lobPo As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
-                        If Not IsNothing(lobPo) Then
+                        Dim lldpRemTbl As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
+                        If Not IsNothing(lldpRemTbl) Then
                             If Not String.IsNullOrEmpty(onerow.Value) Then
-                                lobPo.lldpRemSysdesc = Trim(CStr(onerow.Value))
+                                lldpRemTbl.lldpRemSysdesc = Trim(CStr(onerow.Value))
                             Else
-                                lobPo.lldpRemSysdesc = ""
+                                lldpRemTbl.lldpRemSysdesc = ""
                             End If
                         End If
 
                     Case onerow.OID.StartsWith("1.0.8802.1.1.2.1.4.1.1.11.")
                         RemIndex = result(result.Length - 1)
                         LocalPortNum = result(result.Length - 2)
-                        Dim lobPo As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
-                        If Not IsNothing(lobPo) Then
+                        Dim lldpRemTbl As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
+                        If Not IsNothing(lldpRemTbl) Then
                             If Not String.IsNullOrEmpty(onerow.Value) Then
                             Else
                             End If
@@ -221,8 +221,8 @@ Partial Public Class SNMP_Info
                     Case onerow.OID.StartsWith("1.0.8802.1.1.2.1.4.1.1.12.")
                         RemIndex = result(result.Length - 1)
                         LocalPortNum = result(result.Length - 2)
-                        Dim lobPo As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
-                        If Not IsNothing(lobPo) Then
+                        Dim lldpRemTbl As SNMP_lldpRemTable = LLDPRemoteTable.Find(Function(x) x.lldpRemLocalPortNum = LocalPortNum AndAlso x.lldpRemIndex = RemIndex)
+                        If Not IsNothing(lldpRemTbl) Then
                             If Not String.IsNullOrEmpty(onerow.Value) Then
                             End If
                         End If

@@ -14,19 +14,19 @@ Partial Public Class SNMP_Info
             SnmpTarget.DefaultTimeout = _GlobalTimeout
             SnmpTarget.DefaultRetries = _GlobalRetries
             Dim s1 As Snmp_pp.Snmp = Nothing
-            Dim vv_StatusSNMP As ArrayList = Nothing
-            Dim vvv_StatusSNMP As ArrayList = New ArrayList()
+            Dim interfaces As ArrayList = Nothing
+            Dim ifIndexes As ArrayList = New ArrayList()
 
             Try
 
                 'Get all interfaces
-                vvv_StatusSNMP = Me.getSNMP_InterfaceIndexNumber(ipaddress, readcommunity, writeCommunity, Version)
-                If IsNothing(vvv_StatusSNMP) = True Then
+                ifIndexes = Me.getSNMP_InterfaceIndexNumber(ipaddress, readcommunity, writeCommunity, Version)
+                If IsNothing(ifIndexes) = True Then
                     RaiseEvent ReturnError("getSNMP_IfIndex - InterfaceNumbers", "NoInterface Numbers")
                 Else
                     ' ReturnError also carries this informational count, so handlers see it on
                     ' success too.
-                    RaiseEvent ReturnError("getSNMP_IfIndex - InterfaceNumbers", "Interfaces " & vvv_StatusSNMP.Count)
+                    RaiseEvent ReturnError("getSNMP_IfIndex - InterfaceNumbers", "Interfaces " & ifIndexes.Count)
                 End If
 
                 Dim arr_ItfStatus As New ArrayList
@@ -73,19 +73,19 @@ Partial Public Class SNMP_Info
                     RaiseEvent ReturnError("getSNMP_IfIndex - snmpget", ex1.Message)
                 End Try
 
-                Dim v1_v As Snmp_pp.Vb = SnmpResult1.Vbs(0)
-                Dim d1_d As Snmp_pp.SnmpSyntax = v1_v.Value
-                Dim i1_i As Snmp_pp.SnmpInt32 = d1_d
+                Dim ifNumberVb As Snmp_pp.Vb = SnmpResult1.Vbs(0)
+                Dim ifNumberSyntax As Snmp_pp.SnmpSyntax = ifNumberVb.Value
+                Dim ifNumber As Snmp_pp.SnmpInt32 = ifNumberSyntax
                 'If NoInterfaces > 0 then get an array of names
-                If i1_i.Value > 0 Then
-                    vv_StatusSNMP = New ArrayList
+                If ifNumber.Value > 0 Then
+                    interfaces = New ArrayList
 
                     ' Each interface costs one Get per column, 12 round trips. A Nothing index
                     ' list throws on Count and ends in the outer Catch.
-                    For i = 0 To vvv_StatusSNMP.Count - 1
+                    For i = 0 To ifIndexes.Count - 1
                         Dim u As New SNMP_IfIndexOperationalStatus
                         u.InterfaceType = 0
-                        Dim intNum As Integer = vvv_StatusSNMP.Item(i)
+                        Dim intNum As Integer = ifIndexes.Item(i)
                         For j = 0 To arr_ItfStatus.Count - 1
                             Dim val As String = arr_ItfStatus(j) & "." & intNum
                             Dim oid As New Snmp_pp.Oid(val)
@@ -94,26 +94,26 @@ Partial Public Class SNMP_Info
                             Dim vv As Object = Nothing
                             Try
                                 SnmpResult = s1.Invoke(p, t)
-                                Dim v_v As Snmp_pp.Vb = SnmpResult.Vbs(0)
-                                Dim d_d As Snmp_pp.SnmpSyntax = v_v.Value
-                                Select Case d_d.SmiSyntax
+                                Dim resultVb As Snmp_pp.Vb = SnmpResult.Vbs(0)
+                                Dim syntax As Snmp_pp.SnmpSyntax = resultVb.Value
+                                Select Case syntax.SmiSyntax
                                     Case Snmp_pp.SmiSyntax.Counter32
-                                        Dim i32 As Snmp_pp.Counter32 = d_d
+                                        Dim i32 As Snmp_pp.Counter32 = syntax
                                         vv = i32.ValueAsInt64
                                     Case Snmp_pp.SmiSyntax.Counter64
-                                        Dim i64 As Snmp_pp.Counter64 = d_d
+                                        Dim i64 As Snmp_pp.Counter64 = syntax
                                         vv = i64.ValueAsInt64
                                     Case Snmp_pp.SmiSyntax.Gauge32
-                                        Dim i32 As Snmp_pp.Gauge32 = d_d
+                                        Dim i32 As Snmp_pp.Gauge32 = syntax
                                         vv = i32.ValueAsInt64
                                     Case Snmp_pp.SmiSyntax.Integer
-                                        Dim i32 As Snmp_pp.SnmpInt32 = d_d
+                                        Dim i32 As Snmp_pp.SnmpInt32 = syntax
                                         vv = i32.Value
                                     Case Snmp_pp.SmiSyntax.IpAddress
-                                        Dim ip As Snmp_pp.IpAddress = d_d
+                                        Dim ip As Snmp_pp.IpAddress = syntax
                                         vv = ip.ToString
                                     Case Snmp_pp.SmiSyntax.OctetString
-                                        Dim s As Snmp_pp.OctetStr = d_d
+                                        Dim s As Snmp_pp.OctetStr = syntax
                                         ' ifPhysAddress is formatted as two uppercase hex digits
                                         ' per byte joined by colons, e.g. bytes 0, 26, 43 give
                                         ' "00:1A:2B". An empty address gives "".
@@ -122,8 +122,8 @@ Partial Public Class SNMP_Info
                                             vv = ""
                                             Dim octet As String = ""
                                             If addr.Length > 0 Then
-                                                For z_nn As Integer = 0 To addr.Length - 1
-                                                    octet = Hex(addr(z_nn))
+                                                For k As Integer = 0 To addr.Length - 1
+                                                    octet = Hex(addr(k))
                                                     If octet.Length <> 2 Then
                                                         octet = "0" & octet
                                                     End If
@@ -138,7 +138,7 @@ Partial Public Class SNMP_Info
                                         End If
 
                                     Case Snmp_pp.SmiSyntax.TimeTicks
-                                        Dim ticks As Snmp_pp.TimeTicks = d_d
+                                        Dim ticks As Snmp_pp.TimeTicks = syntax
                                         vv = ticks.ValueAsInt64
                                     ' OPAQUE, NSAP and any other syntax leave vv as Nothing and
                                     ' are handled like a failed Get below.
@@ -196,14 +196,14 @@ Partial Public Class SNMP_Info
                             End Select
                             vv = Nothing
                         Next
-                        vv_StatusSNMP.Add(u)
+                        interfaces.Add(u)
                     Next
                 End If
                 p1 = Nothing
                 SnmpResult1 = Nothing
-                v1_v = Nothing
-                d1_d = Nothing
-                Return vv_StatusSNMP
+                ifNumberVb = Nothing
+                ifNumberSyntax = Nothing
+                Return interfaces
             Catch ex As Exception
                 RaiseEvent ReturnError("Error in getSNMP_IfIndex - SNMP " & ipaddress, ex.Message)
                 ' s1 is set to Nothing after Dispose so that Finally does not dispose it a second
@@ -234,8 +234,8 @@ Partial Public Class SNMP_Info
     Public Function getSNMP_IfIndex2(ByVal ipaddress As String, ByVal readcommunity As String, ByVal writeCommunity As String, Optional ByVal Version As Integer = 1) As List(Of SNMP_IfIndexOperationalStatus)
 
         Dim list_IfInterfaces As New List(Of SNMP_IfIndexOperationalStatus)
+        Dim list_IfEntry As New List(Of SNMP_Walk_Data)
         Dim list_IfName As New List(Of SNMP_Walk_Data)
-        Dim list_IfDescr As New List(Of SNMP_Walk_Data)
         Dim list_IfAlias As New List(Of SNMP_Walk_Data)
         Dim list_IfHighSpeed As New List(Of SNMP_Walk_Data)
 
@@ -244,26 +244,25 @@ Partial Public Class SNMP_Info
             SnmpTarget.DefaultTimeout = _GlobalTimeout
             SnmpTarget.DefaultRetries = _GlobalRetries
 
-            ' list_IfName holds the whole ifEntry table walk (all columns), which WalkToInterface
+            ' list_IfEntry holds the whole ifEntry table walk (all columns), which WalkToInterface
             ' turns into the interface objects. When this walk returns Nothing, the result stays
             ' the empty list created above.
-            list_IfName = WalkSubTree2(ipaddress, readcommunity, Version, "1.3.6.1.2.1.2.2.1", 5000, 161)
+            list_IfEntry = WalkSubTree2(ipaddress, readcommunity, Version, "1.3.6.1.2.1.2.2.1", 5000, 161)
 
-            ' Despite its name, list_IfDescr holds the ifName column (…31.1.1.1.1).
-            list_IfDescr = WalkSubTree2(ipaddress, readcommunity, Version, "1.3.6.1.2.1.31.1.1.1.1", 5000, 161)
+            list_IfName = WalkSubTree2(ipaddress, readcommunity, Version, "1.3.6.1.2.1.31.1.1.1.1", 5000, 161)
             list_IfHighSpeed = WalkSubTree2(ipaddress, readcommunity, Version, "1.3.6.1.2.1.31.1.1.1.15", 5000, 161)
             list_IfAlias = WalkSubTree2(ipaddress, readcommunity, Version, "1.3.6.1.2.1.31.1.1.1.18", 5000, 161)
 
-            If Not IsNothing(list_IfName) Then
-                list_IfInterfaces = WalkToInterface(list_IfName)
+            If Not IsNothing(list_IfEntry) Then
+                list_IfInterfaces = WalkToInterface(list_IfEntry)
                 If IsNothing(list_IfInterfaces) = True Then
                     RaiseEvent ReturnError("Error in getSNMP_IfIndex2 - IfInterfaces " & ipaddress, " no data in IfInterfaces")
                     Return Nothing
                 End If
             End If
             Try
-                If Not IsNothing(list_IfDescr) Then
-                    list_IfInterfaces = WalkIfNameToInterface(list_IfInterfaces, list_IfDescr)
+                If Not IsNothing(list_IfName) Then
+                    list_IfInterfaces = WalkIfNameToInterface(list_IfInterfaces, list_IfName)
                 Else
                     ' Without ifName data, NodeIfName falls back to the trimmed ifDescr of each
                     ' interface.
@@ -323,8 +322,8 @@ Partial Public Class SNMP_Info
             Return Nothing
         Finally
             ' Only the walk lists are cleared. The returned list_IfInterfaces is left untouched.
-            If Not IsNothing(list_IfName) Then list_IfName.Clear()
-            list_IfName = Nothing
+            If Not IsNothing(list_IfEntry) Then list_IfEntry.Clear()
+            list_IfEntry = Nothing
 
             If Not IsNothing(list_IfAlias) Then list_IfAlias.Clear()
             list_IfAlias = Nothing
@@ -332,8 +331,8 @@ Partial Public Class SNMP_Info
             If Not IsNothing(list_IfHighSpeed) Then list_IfHighSpeed.Clear()
             list_IfHighSpeed = Nothing
 
-            If Not IsNothing(list_IfDescr) Then list_IfDescr.Clear()
-            list_IfDescr = Nothing
+            If Not IsNothing(list_IfName) Then list_IfName.Clear()
+            list_IfName = Nothing
         End Try
     End Function
 

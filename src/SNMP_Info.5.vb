@@ -78,13 +78,13 @@ Partial Public Class SNMP_Info
 
                 Dim syntax As SnmpSyntax = vb.Value
 
-                Dim tinteger As SnmpInt32
+                Dim ifNumber As SnmpInt32
 
                 ' A response that is not an integer makes this conversion throw, which ends
                 ' the function through the same Catch.
-                tinteger = syntax
+                ifNumber = syntax
 
-                If tinteger.Value > 0 Then
+                If ifNumber.Value > 0 Then
                     searchlist = New ArrayList
 
                     For intIfIndex = 0 To ifIndices.Count - 1
@@ -97,42 +97,42 @@ Partial Public Class SNMP_Info
                             ' example, the description of interface 3 is
                             ' "1.3.6.1.2.1.2.2.1.2.3".
                             Dim strOid As String = oidlist(intOid) & "." & intIndex
-                            Dim snFres As New Oid(strOid)
-                            Dim snFgetpdu As New Pdu(PduType.Get, snFres)
-                            Dim snFrespPdu As Pdu
+                            Dim columnOid As New Oid(strOid)
+                            Dim columnPdu As New Pdu(PduType.Get, columnOid)
+                            Dim columnResponse As Pdu
 
                             Try
-                                snFrespPdu = snmp.Invoke(snFgetpdu, target)
-                                Dim snFvb As Vb
-                                snFvb = snFrespPdu.Vbs(0)
-                                Dim snFsyntax As SnmpSyntax
+                                columnResponse = snmp.Invoke(columnPdu, target)
+                                Dim columnVb As Vb
+                                columnVb = columnResponse.Vbs(0)
+                                Dim columnSyntax As SnmpSyntax
 
-                                snFsyntax = snFvb.Value
-                                Select Case snFsyntax.SmiSyntax
+                                columnSyntax = columnVb.Value
+                                Select Case columnSyntax.SmiSyntax
                                     Case SmiSyntax.Counter32
-                                        Dim c32 As Counter32 = snFsyntax
+                                        Dim c32 As Counter32 = columnSyntax
                                         lngValue = c32.ValueAsInt64
 
                                     Case SmiSyntax.Counter64
-                                        Dim c64 As Counter64 = snFsyntax
+                                        Dim c64 As Counter64 = columnSyntax
                                         lngValue = c64.ValueAsInt64
 
                                     Case SmiSyntax.Gauge32
-                                        Dim g32 As Gauge32 = snFsyntax
+                                        Dim g32 As Gauge32 = columnSyntax
                                         lngValue = g32.ValueAsInt64
 
                                     Case SmiSyntax.Integer
-                                        Dim i32 As SnmpInt32 = snFsyntax
+                                        Dim i32 As SnmpInt32 = columnSyntax
                                         lngValue = i32.Value
 
 
                                     Case SmiSyntax.IpAddress
-                                        Dim intIP As IpAddress = snFsyntax
+                                        Dim intIP As IpAddress = columnSyntax
                                         lngValue = intIP.ToString
 
                                     Case SmiSyntax.OctetString
 
-                                        Dim s As OctetStr = snFsyntax
+                                        Dim s As OctetStr = columnSyntax
                                         ' The physical address is rendered as two-digit hex
                                         ' pairs joined by colons. Bytes 0, 26, 43 become
                                         ' "00:1A:2B". All other strings use ToString.
@@ -156,8 +156,8 @@ Partial Public Class SNMP_Info
                                             lngValue = s.ToString
                                         End If
                                     Case SmiSyntax.TimeTicks
-                                        Dim Gug As TimeTicks = snFsyntax
-                                        lngValue = Gug.ValueAsInt64
+                                        Dim ticks As TimeTicks = columnSyntax
+                                        lngValue = ticks.ValueAsInt64
                                     Case SmiSyntax.endOfMibView
                                         ' do nothing
                                     Case SmiSyntax.noSuchInstance

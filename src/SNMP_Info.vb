@@ -99,19 +99,19 @@ Partial Public Class SNMP_Info
                 RaiseEvent ReturnError("RTT SNMP Availability", "Rtt from IP : " & ipaddress & " " & watch.ElapsedMilliseconds.ToString & " ms")
 
                 Dim svb As Vb = rp.Vbs(0)
-                Dim ssx As SnmpSyntax = svb.Value
+                Dim syntax As SnmpSyntax = svb.Value
                 ' An agent reply that is not TimeTicks makes this cast throw, and the general
                 ' Catch handles it.
-                Dim ssxx = DirectCast(ssx, TimeTicks)
-                Dim ssxxx As Long = ssxx.ValueAsInt64
+                Dim ticks = DirectCast(syntax, TimeTicks)
+                Dim uptime As Long = ticks.ValueAsInt64
                 oid = Nothing
                 pdu = Nothing
                 rp = Nothing
                 svb = Nothing
-                ssx = Nothing
+                syntax = Nothing
 
-                RaiseEvent ReturnSNMPUptime(ssxxx)
-                Return ssxxx
+                RaiseEvent ReturnSNMPUptime(uptime)
+                Return uptime
 
             Catch ex As SnmpClassException
                 ' Only this event is raised here, with no message and no IP address.
@@ -155,19 +155,19 @@ Partial Public Class SNMP_Info
                 watch.Stop()
 
                 Dim svb As Vb = rp.Vbs(0)
-                Dim ssx As SnmpSyntax = svb.Value
-                Dim ssxx = DirectCast(ssx, TimeTicks)
-                Dim ssxxx As Long = ssxx.ValueAsInt64
-                RaiseEvent ReturnSNMPUptime(ssxxx)
+                Dim syntax As SnmpSyntax = svb.Value
+                Dim ticks = DirectCast(syntax, TimeTicks)
+                Dim uptime As Long = ticks.ValueAsInt64
+                RaiseEvent ReturnSNMPUptime(uptime)
                 ReturnData.Status = True
-                ReturnData.Value = ssxxx
-                ReturnData.DataType = ssx.SmiSyntax.ToString
+                ReturnData.Value = uptime
+                ReturnData.DataType = syntax.SmiSyntax.ToString
                 ReturnData.ResponseTime = CInt(watch.ElapsedMilliseconds)
                 oid = Nothing
                 pdu = Nothing
                 rp = Nothing
                 svb = Nothing
-                ssx = Nothing
+                syntax = Nothing
                 Return ReturnData
 
             Catch ex As SnmpClassException
@@ -223,9 +223,9 @@ Partial Public Class SNMP_Info
 
                 Dim rp As Pdu = s.Invoke(pdu, ta)
                 Dim svb As Vb = rp.Vbs(0)
-                Dim ssx As SnmpSyntax = svb.Value
-                Dim ssxx As OctetStr = DirectCast(ssx, OctetStr)
-                Dim Sysdescr As String = ssxx.ToString
+                Dim syntax As SnmpSyntax = svb.Value
+                Dim octets As OctetStr = DirectCast(syntax, OctetStr)
+                Dim Sysdescr As String = octets.ToString
                 ' CR and LF are dropped with no space put in their place, for example "Linux" &
                 ' vbCrLf & "host" becomes "Linuxhost".
                 Sysdescr = Sysdescr.Replace(vbCr, "")
@@ -233,13 +233,13 @@ Partial Public Class SNMP_Info
 
                 ReturnData.Status = True
                 ReturnData.Value = Sysdescr
-                ReturnData.DataType = ssx.SmiSyntax.ToString
+                ReturnData.DataType = syntax.SmiSyntax.ToString
 
                 oid = Nothing
                 pdu = Nothing
                 rp = Nothing
                 svb = Nothing
-                ssx = Nothing
+                syntax = Nothing
                 Return ReturnData
             Catch ex As Exception
                 RaiseEvent ReturnError(ipaddress & " get_Sysdescr - generel", ex.Message)
@@ -298,19 +298,19 @@ Partial Public Class SNMP_Info
 
                 Dim rp As Pdu = s.Invoke(pdu, ta)
                 Dim svb As Vb = rp.Vbs(0)
-                Dim ssx As SnmpSyntax = svb.Value
-                Dim ssxx As Oid = DirectCast(ssx, Oid)
+                Dim syntax As SnmpSyntax = svb.Value
+                Dim objectId As Oid = DirectCast(syntax, Oid)
 
 
                 ReturnData.Status = True
-                ReturnData.Value = ssxx.ToString
-                ReturnData.DataType = ssx.SmiSyntax.ToString
+                ReturnData.Value = objectId.ToString
+                ReturnData.DataType = syntax.SmiSyntax.ToString
                 s.Dispose()
                 oid = Nothing
                 pdu = Nothing
                 rp = Nothing
                 svb = Nothing
-                ssx = Nothing
+                syntax = Nothing
                 Return ReturnData
             Catch ex As Exception
                 RaiseEvent ReturnError(ipaddress & " Error in SNMPSysObjectID - end", ex.Message)
