@@ -248,7 +248,7 @@ Namespace Global.FGGeneral
             End Set
         End Property
 
-        Public WriteOnly Property CtrlADmihnNvgen(index As Integer) As Boolean
+        Public WriteOnly Property CtrlAdminNvgen(index As Integer) As Boolean
             Set(value As Boolean)
                 Row(index).rttMonCtrlAdminNvgen = value
             End Set

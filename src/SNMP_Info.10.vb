@@ -6,7 +6,7 @@ Imports FGGeneral
 
 Partial Public Class SNMP_Info
 
-#Region "Juniper"
+#Region "IP SLA"
 
     ''' <summary>
     ''' Builds one item per probe from a walk of the probe admin table. Only the owner column

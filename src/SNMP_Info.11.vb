@@ -528,18 +528,18 @@ Partial Public Class SNMP_Info
                 Dim response As Org.Snmp.Snmp_pp.Pdu = snmp.Invoke(pdu, SnmpTarget)
 
                 'https://stackoverflow.com/questions/57943184/direct-casting-from-snmpsyntax-to-string
-                Dim tmp0 As Org.Snmp.Snmp_pp.Vb = response.Vbs(0)
-                Dim tmp As Org.Snmp.Snmp_pp.SnmpSyntax = tmp0.Value
+                Dim resultVb As Org.Snmp.Snmp_pp.Vb = response.Vbs(0)
+                Dim syntax As Org.Snmp.Snmp_pp.SnmpSyntax = resultVb.Value
                 ' This cast throws if the agent answers with a non-string type. The inner Catch
                 ' then reports it and the function returns 0.
-                Dim tmp2 As Org.Snmp.Snmp_pp.OctetStr = CType(tmp, Org.Snmp.Snmp_pp.OctetStr)
-                Dim tmp3 As String = CType(tmp2, String)
+                Dim octets As Org.Snmp.Snmp_pp.OctetStr = CType(syntax, Org.Snmp.Snmp_pp.OctetStr)
+                Dim usage As String = CType(octets, String)
 
                 'Remove percent sign and replace dots with the culture's decimal separator
-                tmp3 = tmp3.Replace(" %", "")
+                usage = usage.Replace(" %", "")
                 ' CInt parses with the current culture. For example, "12.5 %" becomes 12.5, which
                 ' CInt rounds to 12.
-                tmp3 = tmp3.Replace(".", Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator)
+                usage = usage.Replace(".", Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator)
 
                 snmp.Dispose()
                 snmp = Nothing
@@ -547,11 +547,11 @@ Partial Public Class SNMP_Info
                 o = Nothing
                 pdu = Nothing
                 response = Nothing
-                tmp0 = Nothing
-                tmp = Nothing
+                resultVb = Nothing
+                syntax = Nothing
                 ' snmp was disposed and set to Nothing above, so if CInt fails here the Catch
                 ' skips the Dispose instead of running it twice.
-                Return CInt(tmp3)
+                Return CInt(usage)
 
 
             Catch ex As Exception

@@ -4,10 +4,7 @@ Imports Org.Snmp.Snmp_pp
 Partial Public Class SNMP_Info
 
 
-#Region "Functions to test Interface List"
-
-
-#Region "Interface List Functions"
+#Region "Host Resources CPU"
 
     ''' <summary>
     ''' Walks hrProcessorLoad from HOST-RESOURCES-MIB, which has one row per processor. Any
@@ -24,8 +21,6 @@ Partial Public Class SNMP_Info
             Return Nothing
         End Try
     End Function
-
-#End Region
 
 #End Region
 

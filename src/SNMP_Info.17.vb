@@ -321,12 +321,12 @@ Partial Public Class SNMP_Info
     Public Function readLatestIPSLA_MonitorValue(ByVal ipaddress As String, ByVal readcommunity As String, ByVal version As Integer, ByVal MonitorIndex As Integer) As FGGeneral.SNMP_Data
         Dim result As New FGGeneral.SNMP_Data
         Try
-            Dim LatestMonitorValuetemp As String = SNMPGet(ipaddress, readcommunity, version, "1.3.6.1.4.1.9.9.42.1.2.10.1.2." & MonitorIndex)
+            Dim LatestMonitorSense As String = SNMPGet(ipaddress, readcommunity, version, "1.3.6.1.4.1.9.9.42.1.2.10.1.2." & MonitorIndex)
             Dim LatestMonitorValue As String = SNMPGet(ipaddress, readcommunity, version, "1.3.6.1.4.1.9.9.42.1.2.10.1.1." & MonitorIndex)
             ' A status of "1" counts as a good result. Any other code is copied into StatusText
             ' and reported as full loss (DataLoss 100). An empty string from a failed read falls
             ' into this branch as well.
-            If (LatestMonitorValuetemp = "1") Then
+            If (LatestMonitorSense = "1") Then
                 With result
                     .OID = "1.3.6.1.4.1.9.9.42.1.2.10.1.1." & MonitorIndex
                     .Status = True
@@ -338,7 +338,7 @@ Partial Public Class SNMP_Info
                 With result
                     .OID = "1.3.6.1.4.1.9.9.42.1.2.10.1.1." & MonitorIndex
                     .Status = False
-                    .StatusText = LatestMonitorValuetemp
+                    .StatusText = LatestMonitorSense
                     .Value = LatestMonitorValue
                     .DataLoss = 100
                 End With

@@ -9,7 +9,7 @@ Partial Public Class SNMP_Info
     ''' <returns>The OIDs of the subtree with their data types and values</returns>
     Public Function WalkSubTree(ByVal ip As String, ByVal community As String, ByVal version As Integer, ByVal OIDSubTree As String) As FGGeneral.SNMPWalkCollection
         Try
-            Dim dt As Boolean
+            Dim isBinary As Boolean
             Dim oidPrevious As Oid = Nothing
             Dim ret As New FGGeneral.SNMPWalkCollection
             ' DefaultTimeout and DefaultRetries are shared settings on SnmpTarget. They apply to
@@ -69,8 +69,8 @@ Partial Public Class SNMP_Info
                                 End Try
                             Case SmiSyntax.Integer
                                 Try
-                                    Dim siofinfo As SnmpInt32 = obj
-                                    value += siofinfo.Value
+                                    Dim int32 As SnmpInt32 = obj
+                                    value += int32.Value
                                 Catch ex As Exception
 
                                 End Try
@@ -92,14 +92,14 @@ Partial Public Class SNMP_Info
                                         ' string as binary. The whole value is then shown as hex
                                         ' instead of text.
                                         If b < 32 And b <> 10 And b <> 13 Then ' Clithing at staws here somewhat
-                                            dt = True
+                                            isBinary = True
                                             Exit For
                                         Else
-                                            dt = False
+                                            isBinary = False
                                         End If
 
                                     Next
-                                    If dt Then
+                                    If isBinary Then
                                         ' Each byte becomes two uppercase hex digits, joined by
                                         ' colons. For example, bytes 0, 26, 255 give "00:1A:FF".
                                         ' Hex returns a single digit below 16, hence the padding.
@@ -127,8 +127,8 @@ Partial Public Class SNMP_Info
                                 End Try
                             Case SmiSyntax.ObjectIdentifier
                                 Try
-                                    Dim ipa As Oid = obj
-                                    value = ipa.ToString
+                                    Dim objectId As Oid = obj
+                                    value = objectId.ToString
 
                                 Catch ex As Exception
                                 End Try
@@ -257,8 +257,8 @@ Partial Public Class SNMP_Info
                             End Try
                         Case SmiSyntax.Integer
                             Try
-                                Dim siofinfo As SnmpInt32 = obj
-                                value += siofinfo.Value
+                                Dim int32 As SnmpInt32 = obj
+                                value += int32.Value
                             Catch ex As Exception
 
                             End Try
@@ -291,8 +291,8 @@ Partial Public Class SNMP_Info
                             End Try
                         Case SmiSyntax.ObjectIdentifier
                             Try
-                                Dim rep As Oid = obj
-                                value = rep.ToString
+                                Dim objectId As Oid = obj
+                                value = objectId.ToString
 
                             Catch ex As Exception
                             End Try

@@ -23,9 +23,9 @@ Partial Public Class SNMP_Info
 
                 Dim data As Org.Snmp.Snmp_pp.SnmpSyntax = responsepdu.Vbs(0).Value
 
-                Dim TOID As Org.Snmp.Snmp_pp.OctetStr = CType(data, Org.Snmp.Snmp_pp.OctetStr)
+                Dim octets As Org.Snmp.Snmp_pp.OctetStr = CType(data, Org.Snmp.Snmp_pp.OctetStr)
 
-                Dim Value As String = TOID.ToString
+                Dim Value As String = octets.ToString
                 Value = Value.Replace(vbCr, "")
                 Value = Value.Replace(vbLf, "")
 

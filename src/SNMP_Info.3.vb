@@ -84,7 +84,7 @@ Partial Public Class SNMP_Info
                     ' list throws on Count and ends in the outer Catch.
                     For i = 0 To ifIndexes.Count - 1
                         Dim u As New SNMP_IfIndexOperationalStatus
-                        u.InterfaceType = 0
+                        u.InterfaceType = SNMP_InterfaceType.SNMPLegacy
                         Dim intNum As Integer = ifIndexes.Item(i)
                         For j = 0 To arr_ItfStatus.Count - 1
                             Dim val As String = arr_ItfStatus(j) & "." & intNum

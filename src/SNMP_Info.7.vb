@@ -28,7 +28,7 @@ Partial Public Class SNMP_Info
             _snmpclass = Nothing
             Try
                 Dim AddressArray As ArrayList
-                Dim intstatus As Boolean = False
+                Dim OidFailed As Boolean = False
                 Dim OidArray As New ArrayList
                 OidArray.Add("1.3.6.1.2.1.2.2.1.5")   'ifSpeed
                 OidArray.Add("1.3.6.1.2.1.2.2.1.7")   'ifAdminStatus
@@ -79,38 +79,38 @@ Partial Public Class SNMP_Info
 
                         Dim ReceivePDU As Pdu = _snmpclass.Invoke(RetrivePDU, ctarget)
                         ' Each request carries a single OID, so only the first varbind is read.
-                        Dim Varbindtest As Snmp_pp.Vb = ReceivePDU.Vbs(0)
-                        Dim Valuetest As Snmp_pp.SnmpSyntax = Varbindtest.Value
+                        Dim ReceiveVB As Snmp_pp.Vb = ReceivePDU.Vbs(0)
+                        Dim ReceiveValue As Snmp_pp.SnmpSyntax = ReceiveVB.Value
                         ' Opaque, NsapAddress and any syntax not listed leave VarValue as Nothing.
-                        Select Case Valuetest.SmiSyntax
+                        Select Case ReceiveValue.SmiSyntax
                             Case Snmp_pp.SmiSyntax.Counter32
-                                Dim newsbytes As Snmp_pp.Counter32 = Valuetest
+                                Dim TypedValue As Snmp_pp.Counter32 = ReceiveValue
                                 ' ValueAsInt64 keeps unsigned 32-bit counters positive. A
                                 ' Counter32 at 4294967295 would not fit in an Integer but fits in
                                 ' a Long.
-                                VarValue = newsbytes.ValueAsInt64
+                                VarValue = TypedValue.ValueAsInt64
                             Case Snmp_pp.SmiSyntax.Counter64
-                                Dim newsbytes As Snmp_pp.Counter64 = Valuetest
-                                VarValue = newsbytes.ValueAsInt64
+                                Dim TypedValue As Snmp_pp.Counter64 = ReceiveValue
+                                VarValue = TypedValue.ValueAsInt64
                             Case Snmp_pp.SmiSyntax.Gauge32
-                                Dim newsbytes As Snmp_pp.Gauge32 = Valuetest
-                                VarValue = newsbytes.ValueAsInt64
+                                Dim TypedValue As Snmp_pp.Gauge32 = ReceiveValue
+                                VarValue = TypedValue.ValueAsInt64
 
                             Case Snmp_pp.SmiSyntax.Integer
-                                Dim newsbytes As Snmp_pp.SnmpInt32 = Valuetest
-                                VarValue = newsbytes.Value
+                                Dim TypedValue As Snmp_pp.SnmpInt32 = ReceiveValue
+                                VarValue = TypedValue.Value
 
                             Case Snmp_pp.SmiSyntax.IpAddress
-                                Dim newsbytes As Snmp_pp.IpAddress = Valuetest
-                                VarValue = newsbytes.ToString
+                                Dim TypedValue As Snmp_pp.IpAddress = ReceiveValue
+                                VarValue = TypedValue.ToString
 
                             Case Snmp_pp.SmiSyntax.OctetString
-                                Dim newsbytes As Snmp_pp.OctetStr = Valuetest
+                                Dim TypedValue As Snmp_pp.OctetStr = ReceiveValue
                                 If OidArray(pos) = "1.3.6.1.2.1.2.2.1.6" Then
                                     Dim oct() As Byte
                                     VarValue = ""
                                     Dim tempVarValue As String = ""
-                                    oct = newsbytes.Bytes
+                                    oct = TypedValue.Bytes
 
                                     Dim x As Integer = 0
                                     For x = 0 To oct.Length - 1
@@ -122,11 +122,11 @@ Partial Public Class SNMP_Info
                                     Next x
                                     VarValue = Left(CStr(VarValue), Len(VarValue) - 1)
                                 Else
-                                    VarValue = newsbytes.ToString
+                                    VarValue = TypedValue.ToString
                                 End If
                             Case Snmp_pp.SmiSyntax.TimeTicks
-                                Dim newsbytes As Snmp_pp.TimeTicks = Valuetest
-                                VarValue = newsbytes.ValueAsInt64
+                                Dim TypedValue As Snmp_pp.TimeTicks = ReceiveValue
+                                VarValue = TypedValue.ValueAsInt64
                             Case Snmp_pp.SmiSyntax.Opaque
 
                             Case Snmp_pp.SmiSyntax.NsapAddress
@@ -147,16 +147,16 @@ Partial Public Class SNMP_Info
                             RaiseEvent ReturnError("Error in getSNMP_IfInterfaceCounter -" & ipaddress, ex.Message)
                             RaiseEvent ReturnError("Error in getSNMP_IfInterfaceCounter -" & ipaddress, "OID = " & oidstr)
                         End If
-                        ' Any failed OID sets intstatus, so the result goes out with the error text
+                        ' Any failed OID sets OidFailed, so the result goes out with the error text
                         ' and that field converted from Nothing.
-                        intstatus = True
+                        OidFailed = True
                         VarValue = Nothing
                     Catch ex As Exception
 
                         RaiseEvent ReturnError("Error in getSNMP_IfInterfaceCounter -" & ipaddress, ex.Message)
                         RaiseEvent ReturnError("Error in getSNMP_IfInterfaceCounter -" & ipaddress, "OID = " & oidstr)
                         ErrorMessage = ex.Message
-                        intstatus = True
+                        OidFailed = True
                     End Try
                     ' Values are stored by matching the OID string. Only the OIDs listed in
                     ' OidArray are ever fetched. Cases for other columns never match, and those
@@ -219,14 +219,14 @@ Partial Public Class SNMP_Info
                 Next
 
 
-                If intstatus = False Then
+                If OidFailed = False Then
                     ' NodeIfInUnknownProtos, NodeIfOutQlen and the NodeIfHC fields are passed on
                     ' but never fetched by this method. "Ok" and False mark a run in which no
                     ' OID failed.
                     RaiseEvent ReturnSNMPInOutAllCounters(MonitorTime, ipaddress, Ifinterface, _SNMP_IfIndexOperationalStatus.NodeIfInOctets, _SNMP_IfIndexOperationalStatus.NodeIfOutOctets, _SNMP_IfIndexOperationalStatus.NodeIfInUcastPkts, _SNMP_IfIndexOperationalStatus.NodeIfInNUcastPkts, _SNMP_IfIndexOperationalStatus.NodeIfInDiscards, _SNMP_IfIndexOperationalStatus.NodeIfInErrors, _SNMP_IfIndexOperationalStatus.NodeIfInUnknownProtos, _SNMP_IfIndexOperationalStatus.NodeIfOutUcastPkts, _SNMP_IfIndexOperationalStatus.NodeIfOutNUcastPkts, _SNMP_IfIndexOperationalStatus.NodeIfOutDiscards, _SNMP_IfIndexOperationalStatus.NodeIfOutErrors, _SNMP_IfIndexOperationalStatus.NodeIfOutQlen, False, 0, 0, 1, _SNMP_IfIndexOperationalStatus.NodeIfHCInOctets, _SNMP_IfIndexOperationalStatus.NodeIfHCInUcastPkts, _SNMP_IfIndexOperationalStatus.NodeIfHCInNUcastPkts, _SNMP_IfIndexOperationalStatus.NodeIfHCOutOctets, _SNMP_IfIndexOperationalStatus.NodeIfHCOutUcastPkts, _SNMP_IfIndexOperationalStatus.NodeIfHCOutNUcastPkts, _SNMP_IfIndexOperationalStatus.NodeAdminStatus, _SNMP_IfIndexOperationalStatus.NodeOperStatus, _SNMP_IfIndexOperationalStatus.NodeLastChange, "Ok", InterfaceType, _SNMP_IfIndexOperationalStatus.NodeSpeed)
 
                 Else
-                    If intstatus = True Then
+                    If OidFailed = True Then
 
                         ' This is the same event, with True as the timeout flag and the last error
                         ' text. Fields fetched before or after the failure still carry their

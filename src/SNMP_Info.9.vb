@@ -139,7 +139,7 @@ Partial Public Class SNMP_Info
                                                                False, 0, 0, 1,
                                                                ifindextemp.NodeIfHCInOctets, ifindextemp.NodeIfHCInUcastPkts, ifindextemp.NodeIfHCInNUcastPkts, ifindextemp.NodeIfHCOutOctets,
                                                                ifindextemp.NodeIfHCOutUcastPkts, ifindextemp.NodeIfHCOutNUcastPkts,
-                                                               ifindextemp.NodeAdminStatus, ifindextemp.NodeOperStatus, ifindextemp.NodeLastChange, "OK", 1, ifindextemp.NodeSpeed)
+                                                               ifindextemp.NodeAdminStatus, ifindextemp.NodeOperStatus, ifindextemp.NodeLastChange, "OK", SNMP_InterfaceType.FiberChannel, ifindextemp.NodeSpeed)
 
                 Else
                     ' On a failed query ifindextemp holds only what its constructor set, and the
@@ -154,7 +154,7 @@ Partial Public Class SNMP_Info
                                                                True, 0, 0, 1,
                                                                ifindextemp.NodeIfHCInOctets, ifindextemp.NodeIfHCInUcastPkts, ifindextemp.NodeIfHCInNUcastPkts, ifindextemp.NodeIfHCOutOctets,
                                                                ifindextemp.NodeIfHCOutUcastPkts, ifindextemp.NodeIfHCOutNUcastPkts,
-                                                               ifindextemp.NodeAdminStatus, ifindextemp.NodeOperStatus, ifindextemp.NodeLastChange, bc.StatusText, 1, ifindextemp.NodeSpeed)
+                                                               ifindextemp.NodeAdminStatus, ifindextemp.NodeOperStatus, ifindextemp.NodeLastChange, bc.StatusText, SNMP_InterfaceType.FiberChannel, ifindextemp.NodeSpeed)
                 End If
             End If
 
@@ -487,8 +487,8 @@ Partial Public Class SNMP_Info
                         ' rttMonCtrlAdminStatus
                         rttadmincoll.CtrlAdminStatus(CInt(splitstr)) = CInt(valsnmp.ToString)
                     ElseIf splitstr2.Contains("1.3.6.1.4.1.9.9.42.1.2.1.1.10") Then
-                        ' rttMonCtrlAdminmihnvgen
-                        rttadmincoll.CtrlADmihnNvgen(CInt(splitstr)) = (CInt(valsnmp.ToString) = 1)
+                        ' rttMonCtrlAdminNvgen
+                        rttadmincoll.CtrlAdminNvgen(CInt(splitstr)) = (CInt(valsnmp.ToString) = 1)
                     End If
 
 
