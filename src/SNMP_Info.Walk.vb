@@ -67,7 +67,8 @@ Partial Public Class SNMP_Info
 								Dim val As Object = Nothing
 								Select Case typ.SmiSyntax
 									Case SmiSyntax.OctetString
-
+										' Every octet string stops at this first case and keeps no value; the
+										' OctetString case further down is reached by UInteger32 only.
 									Case SmiSyntax.Counter32
 										Try
 											Dim x As Counter32 = typ
@@ -263,7 +264,8 @@ Partial Public Class SNMP_Info
 								Dim val As Object = Nothing
 								Select Case typ.SmiSyntax
 									Case SmiSyntax.OctetString
-
+										' Every octet string stops at this first case and keeps no value; the
+										' OctetString case further down is reached by UInteger32 only.
 									Case SmiSyntax.Counter32
 										Try
 											Dim x As Counter32 = typ
