@@ -253,8 +253,6 @@ Partial Public Class SNMP_Info
             o = New Oid(OID)
             requestPdu = New Pdu(PduType.Get, o)
             responsePdu = snmpSession.Invoke(requestPdu, target)
-            Dim vbc As Vb = responsePdu.Vbs(0)
-            Dim snmptag As SnmpSyntax = vbc.Value
             datalist = SNMPValToWalkData(responsePdu.Vbs)
             snmpSession.Dispose()
 
@@ -262,8 +260,6 @@ Partial Public Class SNMP_Info
             o = Nothing
             requestPdu = Nothing
             responsePdu = Nothing
-            vbc = Nothing
-            snmptag = Nothing
 
             ' Only the first converted varbind is returned. Nothing signals any failure.
             Return datalist(0)
